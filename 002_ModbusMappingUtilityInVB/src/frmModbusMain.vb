@@ -24,11 +24,11 @@ Public Class frmModbusMain
     Dim Deviceid As Integer
     Dim NofRegister As Integer
     Dim mbytArrPollRepeateRecord(7) As Byte
-    Dim mobjCRC As New Cls_CRC
+    Dim mobjCRC As New Communication.CRC
     Dim mintByteToRead As Integer
     Dim mBlnParseError As Boolean
     Dim _OBJRXBYTES() As Byte
-    Dim clsCRC As New Cls_CRC
+    Dim clsCRC As New Communication.CRC
     Dim m_SbCSVLine As New System.Text.StringBuilder
     Dim m_SbCSVLine2 As New System.Text.StringBuilder
     Dim m_SbCSVLinetemp As New System.Text.StringBuilder
@@ -136,8 +136,10 @@ Public Class frmModbusMain
                     m_strIPAddress = txtIPAddress.Text
                     m_intPortNo = txtServicePort.Text
                     Try
-                        ' The stream is closed before the client on disconnect.
+                        ' The stream is closed before the client on disconnect. A closed
+                        ' client cannot connect again, so each connect takes a fresh one.
                         If Not (_LobjTCPPort.Connected) Then
+                            _LobjTCPPort = New TcpClient
                             _LobjTCPPort.Connect(m_strIPAddress, m_intPortNo)
                             _LObjNetworkStream = _LobjTCPPort.GetStream()
                             Dim msg As String = MessageBox.Show(" TCP Connection Open", "TCP", MessageBoxButtons.OK, MessageBoxIcon.Information)

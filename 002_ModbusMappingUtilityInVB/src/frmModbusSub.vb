@@ -33,11 +33,11 @@ Public Class frmModbusSub
     ''' count high and low, then the two CRC bytes.
     ''' </summary>
     Private mbytArrPollRepeateRecord(7) As Byte ''For 8 bytes
-    Private mobjCRC As New Cls_CRC
+    Private mobjCRC As New Communication.CRC
     Private mintByteToRead As Integer
     Private mBlnParseError As Boolean
     Private _OBJRXBYTES() As Byte
-    Private clsCRC As New Cls_CRC
+    Private clsCRC As New Communication.CRC
     Dim m_SbCSVLine As New StringBuilder
     Dim m_SbCSVLine2 As New StringBuilder
     Dim m_SbCSVLinetemp As New StringBuilder
@@ -109,6 +109,9 @@ Public Class frmModbusSub
         btnRead1.Enabled = True
         Dim lfrmModbuMain As New frmModbusMain
         lfrmModbuMain.ShowDialog()
+        ' The dialog ends hidden, not closed, and Mono gives back the windows that a dialog
+        ' disabled only when it closes.
+        Me.Enabled = True
     End Sub
 
     ''' <summary>
@@ -295,10 +298,10 @@ Public Class frmModbusSub
                                 Dim strFloat_2143 As String = ""
                                 Dim strByteNumber As String = ""
 
-                                ' Every decoded value below passes through this Single before it
-                                ' reaches the record. Integers above 16777216 (2^24) and all
-                                ' doubles are therefore held to Single precision.
-                                Dim Float1234 As Single
+                                ' Every decoded value below passes through this Double before it
+                                ' reaches the record, so 32-bit integers and doubles keep all their
+                                ' digits.
+                                Dim Float1234 As Double
 
                                 Dim lbytCRCLow As Byte
                                 Dim lbytCRCHigh As Byte
@@ -678,8 +681,12 @@ Public Class frmModbusSub
                             ' The reply is a 7-byte header (transaction, protocol, length, unit
                             ' ID), then the function code, the byte count and two bytes per
                             ' register, with no CRC. For example, 10 registers give 7 + 2 + 20 =
-                            ' 29 bytes. The same formula is used for coil and status reads.
+                            ' 29 bytes. Coil and status reads pack eight points per byte, rounded
+                            ' up, so 10 points give 7 + 2 + 2 = 11 bytes.
                             mintByteToRead = (mintMBSNoRegister * 2) + 9
+                            If mintMBSFunCode = Modbus.enmMbsFunCode.Read_Coil_Status Or mintMBSFunCode = Modbus.enmMbsFunCode.Read_Input_Status Then
+                                mintByteToRead = Math.Ceiling(mintMBSNoRegister / 8) + 9
+                            End If
                             ' The ID is raised after the request is packed, so this request
                             ' carries the old value and the next one carries the new value.
                             lIntTransactionId += 1
@@ -751,18 +758,18 @@ Public Class frmModbusSub
                                 Dim lByte_65872143(7) As Byte
                                 Dim lByte_56781234(7) As Byte
 
-                                ' As in the serial branch, every value passes through a Single
+                                ' As in the serial branch, every value passes through a Double
                                 ' before it is stored.
-                                Dim lfloatDouble As Single
+                                Dim lfloatDouble As Double
 
                                 'parse data 
-                                For i = 3 To _OBJRXBYTES.Length - 3    ' data start after 3 byte in receive ote
+                                For i = 9 To _OBJRXBYTES.Length - 1    ' data start after 9 byte in receive note
 
-                                    ' The index window and width checks match the serial branch.
-                                    ' There is a row for each i from 3 to Length - 3, with 16-,
+                                    ' A TCP reply has a 9-byte head and no CRC, so its data bytes are
+                                    ' 9 to Length - 1. There is a row for each, with 16-,
                                     ' 32- and 64-bit values only where i + 1, i + 3 or i + 7 stay
-                                    ' at or below Length - 3. For a 29-byte reply that is i = 3 to
-                                    ' 26.
+                                    ' at or below Length - 1. For a 29-byte reply that is i = 9 to
+                                    ' 28.
                                     Dim objCsvRecord = New Cls_Mapping()
                                     m_SbCSVLinetemp.Append("ID")
                                     m_SbCSVLinetemp.Append(",DateTime")
@@ -778,7 +785,7 @@ Public Class frmModbusSub
                                     m_SbCSVLinetemp.Append(",ByteValue")
                                     m_SbCSVLine1.Append("," & _OBJRXBYTES(i))
                                     objCsvRecord.ByteValue = _OBJRXBYTES(i)
-                                    If i < _OBJRXBYTES.Length - 3 Then
+                                    If i < _OBJRXBYTES.Length - 1 Then
                                         'parse 16 bit data 
                                         lByte_12(0) = _OBJRXBYTES(i)
                                         lByte_12(1) = _OBJRXBYTES(i + 1)
@@ -803,7 +810,7 @@ Public Class frmModbusSub
                                     End If
 
                                     'parse 32 bit data 
-                                    If i < _OBJRXBYTES.Length - 5 Then
+                                    If i < _OBJRXBYTES.Length - 3 Then
                                         lByte_1234(0) = _OBJRXBYTES(i)
                                         lByte_1234(1) = _OBJRXBYTES(i + 1)
                                         lByte_1234(2) = _OBJRXBYTES(i + 2)
@@ -877,7 +884,7 @@ Public Class frmModbusSub
                                     End If
 
                                     'parse 64 bit data 
-                                    If i < _OBJRXBYTES.Length - 9 Then
+                                    If i < _OBJRXBYTES.Length - 7 Then
 
                                         lByte_12345678(0) = _OBJRXBYTES(i)
                                         lByte_12345678(1) = _OBJRXBYTES(i + 1)

@@ -11,6 +11,17 @@ namespace Communication.Serial
 {
     public class Modbus
     {
+        /// <summary>
+        /// The function codes of the four reads.
+        /// </summary>
+        public enum enmMbsFunCode
+        {
+            Read_Coil_Status = 1,
+            Read_Input_Status = 2,
+            Read_Holding_Reg = 3,
+            Read_Input_Reg = 4
+        }
+
         CRC mobjCRC = new CRC();
         public bool ClosePort(ref System.IO.Ports.SerialPort pobjSerialPort)
         {
@@ -352,10 +363,9 @@ namespace Communication.Serial
                 arrbyteReceiveData[1] = Convert.ToByte(iSlaveFunctionCode);
                 arrbyteReceiveData[2] = Convert.ToByte(pushortStartingAddress >> 8);
                 arrbyteReceiveData[3] = Convert.ToByte(pushortStartingAddress % 256);
-                arrbyteReceiveData[4] = Convert.ToByte(0);
-                // Byte 5 receives Convert.ToByte of the bool, which is 1 or 0, and byte 4 is
-                // always 0.
-                arrbyteReceiveData[5] = Convert.ToByte(pboolWriteData);
+                // Modbus takes FF 00 for ON and 00 00 for OFF in bytes 4 and 5.
+                arrbyteReceiveData[4] = Convert.ToByte(pboolWriteData ? 0xFF : 0x00);
+                arrbyteReceiveData[5] = Convert.ToByte(0);
 
                 mobjCRC.mbus_CalcCRCBytes(arrbyteReceiveData, 6, ref arrbyteReceiveData[6], ref arrbyteReceiveData[7]);
 
