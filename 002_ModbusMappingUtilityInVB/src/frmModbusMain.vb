@@ -80,15 +80,15 @@ Public Class frmModbusMain
         Dim regexIPAddress As New Regex("^(?:(?:25[0-5]|2[0-4]\d|[01]\d\d|\d?\d)(?(?=\.?\d)\.)){4}$")
         ' The port must be exactly three digits: "502" passes, but "80" and "5020" are rejected.
         Dim regexPort As New Regex("^([0-9]{3})$")
-        ' These checks run for every connection type, so a serial connect also needs a valid IP
-        ' address and port.
-        If txtIPAddress.Text = "" Then
+        ' These checks run for a TCP connect only; a serial connect leaves the IP address and
+        ' port blank.
+        If cmbConnectionType.SelectedIndex = 1 AndAlso txtIPAddress.Text = "" Then
             Dim msg As String = MessageBox.Show("IP address cant be blank", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
-        ElseIf Not regexIPAddress.IsMatch(txtIPAddress.Text) Then
+        ElseIf cmbConnectionType.SelectedIndex = 1 AndAlso Not regexIPAddress.IsMatch(txtIPAddress.Text) Then
             Dim msg As String = MessageBox.Show("The IP address is not in correct format", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
-        ElseIf txtServicePort.Text = "" Then
+        ElseIf cmbConnectionType.SelectedIndex = 1 AndAlso txtServicePort.Text = "" Then
             Dim msg As String = MessageBox.Show("Port cant be blank", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
-        ElseIf Not regexPort.IsMatch(txtServicePort.Text) Then
+        ElseIf cmbConnectionType.SelectedIndex = 1 AndAlso Not regexPort.IsMatch(txtServicePort.Text) Then
             Dim msg As String = MessageBox.Show("The Port is not in correct format", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Else
             Try

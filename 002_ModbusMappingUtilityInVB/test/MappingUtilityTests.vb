@@ -78,17 +78,21 @@ Public Class MappingUtilityTests
     End Sub
 
     ''' <summary>
-    ''' Connection > Connect; in the dialog the connection type, the device's port and address, and
-    ''' Connect; the message that answers is dismissed.
+    ''' Connection > Connect; in the dialog the connection type, the device's port, for TCP its
+    ''' address, and Connect; the message that answers is dismissed.
     ''' </summary>
     Private Sub Connect(connectionType As String)
         Answer(Sub(window)
                    Dim dialog = DirectCast(window, frmModbusMain)
                    dialog.cmbConnectionType.SelectedItem = connectionType
                    dialog.cmbSelectPort.SelectedItem = "/dev/ttyUSB0"
-                   dialog.txtIPAddress.Text = "127.0.0.1"
-                   dialog.txtServicePort.Text = "502"
+                   If connectionType = "TCP" Then
+                       dialog.txtIPAddress.Text = "127.0.0.1"
+                       dialog.txtServicePort.Text = "502"
+                   End If
                    dialog.btnConnect.PerformClick()
+                   ' A refused connect leaves the dialog open; the test then fails instead of waiting.
+                   dialog.Hide()
                End Sub, AddressOf Dismiss)
         main.ConnectToolStripMenuItem.PerformClick()
     End Sub
@@ -169,6 +173,7 @@ Public Class MappingUtilityTests
     Public Sub ConnectionDialogChecksTheAddressAndPort()
         Answer(Sub(window)
                    Dim dialog = DirectCast(window, frmModbusMain)
+                   dialog.cmbConnectionType.SelectedItem = "TCP"
                    For Each entry In {({"", "502"}), ({"127.0.0.300", "502"}), ({"127.0.0.1", ""}), ({"127.0.0.1", "5020"})}
                        dialog.txtIPAddress.Text = entry(0)
                        dialog.txtServicePort.Text = entry(1)
