@@ -78,8 +78,8 @@ Public Class frmModbusMain
 
     Private Sub btnConnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnConnect.Click
         Dim regexIPAddress As New Regex("^(?:(?:25[0-5]|2[0-4]\d|[01]\d\d|\d?\d)(?(?=\.?\d)\.)){4}$")
-        ' The port must be exactly three digits: "502" passes, but "80" and "5020" are rejected.
-        Dim regexPort As New Regex("^([0-9]{3})$")
+        ' The port takes one to five digits, so "80", "502" and "5020" all pass.
+        Dim regexPort As New Regex("^([0-9]{1,5})$")
         ' These checks run for a TCP connect only; a serial connect leaves the IP address and
         ' port blank.
         If cmbConnectionType.SelectedIndex = 1 AndAlso txtIPAddress.Text = "" Then

@@ -101,7 +101,8 @@ Public Class frmModbusSub
     End Sub
 
     ''' <summary>
-    ''' Read is enabled before the connection dialog opens, and the dialog result is not checked.
+    ''' Read is enabled before the connection dialog opens. A dialog that is closed or fails to
+    ''' connect offers Connect again, and Read then ends disabled with it.
     ''' </summary>
     Private Sub ConnectToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ConnectToolStripMenuItem.Click
         ConnectToolStripMenuItem.Enabled = False
@@ -112,6 +113,7 @@ Public Class frmModbusSub
         ' The dialog ends hidden, not closed, and Mono gives back the windows that a dialog
         ' disabled only when it closes.
         Me.Enabled = True
+        btnRead1.Enabled = DisconnectToolStripMenuItem.Enabled
     End Sub
 
     ''' <summary>
@@ -263,8 +265,8 @@ Public Class frmModbusSub
                             'define Byte array for set byte received size 
                             ReDim _OBJRXBYTES(mintByteToRead - 1)
                             ' ReDim above creates a zero-filled array of exactly the expected
-                            ' reply size. If the reply never completes, the parse below still runs
-                            ' over these zeros.
+                            ' reply size. If the reply never completes, the check below reports it
+                            ' instead of parsing these zeros.
                             lngTickCount = Environment.TickCount 'get current tick count
                             Thread.Sleep(10)
                             ' This waits up to 1000 ms, checking every 200 ms.
@@ -307,6 +309,17 @@ Public Class frmModbusSub
                                 Dim lbytCRCHigh As Byte
                                 Dim objCalc As New mcCalc
                                 clsCRC.mbus_CalcCRCBytes(_OBJRXBYTES, _OBJRXBYTES.Length - 2, lbytCRCLow, lbytCRCHigh)
+System.IO.File.AppendAllText("/tmp/dbg.txt", "read " & Tag1 & vbLf)
+System.IO.File.AppendAllText("/tmp/dbg.txt", intBytesRead & " " & mintByteToRead & " " & lbytCRCLow & " " & lbytCRCHigh & " " & BitConverter.ToString(_OBJRXBYTES) & vbLf)
+                                ' A reply that did not come in full within the wait, or whose last
+                                ' two bytes are not its CRC, is reported and nothing is listed.
+                                If intBytesRead < mintByteToRead Then
+                                    Dim lstrReplyMsg As String = System.Windows.Forms.MessageBox.Show("No complete reply from the device", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                    Exit Try
+                                ElseIf lbytCRCLow <> _OBJRXBYTES(_OBJRXBYTES.Length - 2) Or lbytCRCHigh <> _OBJRXBYTES(_OBJRXBYTES.Length - 1) Then
+                                    Dim lstrReplyMsg As String = System.Windows.Forms.MessageBox.Show("The reply failed its CRC check", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                    Exit Try
+                                End If
                                 Dim dt As DateTime = Now
                                 Dim lByte_1234(3) As Byte
                                 Dim lByte_2143(3) As Byte
@@ -637,6 +650,7 @@ Public Class frmModbusSub
 
 
                                 Next
+System.IO.File.AppendAllText("/tmp/dbg.txt", "count " & m_objList.Count & vbLf)
 
                             Catch ex As Exception
                                 mBlnParseError = True
@@ -703,22 +717,24 @@ Public Class frmModbusSub
 
                             _OBJRXBYTES = Nothing : ReDim _OBJRXBYTES(mintByteToRead - 1)
                             lngTickCount = Environment.TickCount
-                            ' This waits up to 500 ms for the full reply.
+                            ' This waits up to 500 ms for the full reply, and no single read
+                            ' blocks longer than that.
+                            _LObjNetworkStream.ReadTimeout = 500
                             While (Environment.TickCount - lngTickCount) < 500 And intTotalByteRead < mintByteToRead
                                 Try
-                                    ' Any exception from the read is swallowed by the empty Catch
-                                    ' below, so the loop keeps trying until the 500 ms run out.
-                                    intLoopReadByte = _LObjNetworkStream.Read(_OBJRXBYTES, intTotalByteRead, mintByteToRead)
+                                    ' Each read asks only for the bytes still missing, after those
+                                    ' already in the buffer.
+                                    intLoopReadByte = _LObjNetworkStream.Read(_OBJRXBYTES, intTotalByteRead, mintByteToRead - intTotalByteRead)
                                     intTotalByteRead += intLoopReadByte
 
                                     If intTotalByteRead >= ByteToRead Then
                                         Exit While
                                     Else
-                                        ' A read that returns fewer bytes than expected while the
-                                        ' socket is still connected closes the stream and the
-                                        ' socket and leaves the handler. In that case nothing is
-                                        ' parsed and the list view is not refreshed.
-                                        If _LobjTCPPort.Connected Then
+                                        ' A reply can come in several pieces, so the loop reads on
+                                        ' while the socket is connected. A socket that is no longer
+                                        ' connected has its stream and socket closed, and the
+                                        ' handler is left with nothing parsed.
+                                        If Not _LobjTCPPort.Connected Then
                                             Try
                                                 _LObjNetworkStream.Close()
                                                 _LobjTCPPort.Close()
@@ -731,7 +747,9 @@ Public Class frmModbusSub
                                     End If
 
                                 Catch ex As Exception
-
+                                    ' A failed read, such as a dropped connection, goes to the
+                                    ' Catch of this branch, which shows it.
+                                    Throw
                                 End Try
                             End While
 
@@ -740,6 +758,12 @@ Public Class frmModbusSub
 
                             'process Data in Byte array 
                             Try
+                                ' A reply that did not come in full within the wait is reported and
+                                ' nothing is listed.
+                                If intTotalByteRead < mintByteToRead Then
+                                    Dim lstrReplyMsg As String = System.Windows.Forms.MessageBox.Show("No complete reply from the device", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                    Exit Try
+                                End If
                                 Dim dt As DateTime = Now
                                 Dim lByte_1234(3) As Byte
                                 Dim lByte_2143(3) As Byte

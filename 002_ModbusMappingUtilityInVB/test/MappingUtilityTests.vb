@@ -1,5 +1,7 @@
+Imports System.Net
 Imports System.Net.Sockets
 Imports System.Reflection
+Imports System.Threading.Tasks
 Imports System.Windows.Forms
 Imports Communication.TCP
 Imports ModbusMappingUtilityInVB
@@ -79,16 +81,16 @@ Public Class MappingUtilityTests
 
     ''' <summary>
     ''' Connection > Connect; in the dialog the connection type, the device's port, for TCP its
-    ''' address, and Connect; the message that answers is dismissed.
+    ''' address and port, and Connect; the message that answers is dismissed.
     ''' </summary>
-    Private Sub Connect(connectionType As String)
+    Private Sub Connect(connectionType As String, Optional port As String = "502")
         Answer(Sub(window)
                    Dim dialog = DirectCast(window, frmModbusMain)
                    dialog.cmbConnectionType.SelectedItem = connectionType
                    dialog.cmbSelectPort.SelectedItem = "/dev/ttyUSB0"
                    If connectionType = "TCP" Then
                        dialog.txtIPAddress.Text = "127.0.0.1"
-                       dialog.txtServicePort.Text = "502"
+                       dialog.txtServicePort.Text = port
                    End If
                    dialog.btnConnect.PerformClick()
                    ' A refused connect leaves the dialog open; the test then fails instead of waiting.
@@ -107,6 +109,23 @@ Public Class MappingUtilityTests
         write(modbus, client)
         modbus.CloseTCPPort(client)
     End Sub
+
+    ''' <summary>
+    ''' A device of the test's own on a free port of this machine: it takes one request, hands the
+    ''' connection to serve, then closes it. Returns the port.
+    ''' </summary>
+    Private Function DeviceOnAFreePort(serve As Action(Of TcpClient)) As String
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Task.Run(Sub()
+                     Using client = listener.AcceptTcpClient()
+                         client.GetStream().Read(New Byte(11) {}, 0, 12)
+                         serve(client)
+                     End Using
+                     listener.Stop()
+                 End Sub)
+        Return DirectCast(listener.LocalEndpoint, IPEndPoint).Port.ToString()
+    End Function
 
     Private Function Read(pointType As String) As ListViewItem()
         main.cmbModbusPointType.Text = pointType
@@ -133,6 +152,16 @@ Public Class MappingUtilityTests
     End Sub
 
     <Fact>
+    Public Sub SerialReadReportsAnIncompleteReply()
+        Connect("Serial")
+        ' The device has no register past 9999, so it answers with a short exception reply.
+        main.txtDeviceAddress.Text = "9999"
+
+        Assert.Empty(Read("03 : HOLDING REGISTER"))
+        Assert.Equal({"Serial Port Connection Open", "No complete reply from the device"}, messages)
+    End Sub
+
+    <Fact>
     Public Sub TcpReadListsEachDataByteInEveryByteOrder()
         WriteOnDevice(Sub(modbus, client) modbus.WriteMultipleRegister(client, 1, 1, 43901, 10, 20, New UShort() {&H1234, &H5678, 0, 0, 0, 0, 0, 0, 0, &HABCD}, 1000))
         Connect("TCP")
@@ -144,6 +173,42 @@ Public Class MappingUtilityTests
         Assert.Equal("4660", rows(0).SubItems(Word21).Text)
         Assert.Equal("305419896", rows(0).SubItems(Long4321).Text)
         Assert.Equal("43981", rows(18).SubItems(Word21).Text)
+    End Sub
+
+    <Fact>
+    Public Sub TcpReadJoinsAReplyThatComesInPieces()
+        ' One register, 0x1234: the head of the reply comes first, its data a moment later.
+        Dim port = DeviceOnAFreePort(Sub(client)
+                                         client.GetStream().Write(New Byte() {0, 1, 0, 0, 0, 5, 1, 3, 2}, 0, 9)
+                                         System.Threading.Thread.Sleep(100)
+                                         client.GetStream().Write(New Byte() {&H12, &H34}, 0, 2)
+                                     End Sub)
+        Connect("TCP", port)
+        main.txtLength.Text = "1"
+
+        Dim rows = Read("03 : HOLDING REGISTER")
+
+        Assert.Equal({"TCP Connection Open"}, messages)
+        Assert.Equal({"18", "52"}, rows.Select(Function(row) row.SubItems(ByteValue).Text))
+    End Sub
+
+    <Fact>
+    Public Sub TcpReadReportsAConnectionThatEndsWithoutAReply()
+        ' The first device closes the connection without an answer, the second resets it.
+        Dim closes As Action(Of TcpClient) = Sub(client) client.Close()
+        Dim resets As Action(Of TcpClient) = Sub(client)
+                                                 client.LingerState = New LingerOption(True, 0)
+                                                 client.Client.Close()
+                                             End Sub
+        For Each device In {closes, resets}
+            Connect("TCP", DeviceOnAFreePort(device))
+            Assert.Empty(Read("03 : HOLDING REGISTER"))
+            Answer(AddressOf Dismiss)
+            main.DisconnectToolStripMenuItem.PerformClick()
+        Next
+
+        Assert.Equal("No complete reply from the device", messages(1))
+        Assert.StartsWith("Error:", messages(4))
     End Sub
 
     <Fact>
@@ -174,7 +239,7 @@ Public Class MappingUtilityTests
         Answer(Sub(window)
                    Dim dialog = DirectCast(window, frmModbusMain)
                    dialog.cmbConnectionType.SelectedItem = "TCP"
-                   For Each entry In {({"", "502"}), ({"127.0.0.300", "502"}), ({"127.0.0.1", ""}), ({"127.0.0.1", "5020"})}
+                   For Each entry In {({"", "502"}), ({"127.0.0.300", "502"}), ({"127.0.0.1", ""}), ({"127.0.0.1", "502000"})}
                        dialog.txtIPAddress.Text = entry(0)
                        dialog.txtServicePort.Text = entry(1)
                        dialog.btnConnect.PerformClick()
@@ -190,8 +255,7 @@ Public Class MappingUtilityTests
 
     <Fact>
     Public Sub ReadChecksTheAddressDeviceIdAndLength()
-        Answer(Sub(dialog) DirectCast(dialog, frmModbusMain).btnClose.PerformClick())
-        main.ConnectToolStripMenuItem.PerformClick()
+        Connect("TCP")
         Answer(AddressOf Dismiss, AddressOf Dismiss, AddressOf Dismiss, AddressOf Dismiss, AddressOf Dismiss, AddressOf Dismiss)
 
         For Each entry In {({"", "1", "10"}), ({"39011", "1", "10"}), ({"3901", "", "10"}), ({"3901", "x", "10"}), ({"3901", "1", ""}), ({"3901", "1", "x"})}
@@ -201,7 +265,7 @@ Public Class MappingUtilityTests
             main.btnRead1.PerformClick()
         Next
 
-        Assert.Equal({"Device Address cant be blank", "The Device Address is not in correct format", "Device ID cant be blank",
+        Assert.Equal({"TCP Connection Open", "Device Address cant be blank", "The Device Address is not in correct format", "Device ID cant be blank",
                       "The Device ID is not in correct format", "Length cant be blank", "The Length is not in correct format"}, messages)
     End Sub
 
