@@ -51,7 +51,10 @@ namespace Communication.OPC
 
                     // Both groups must be created after Connect succeeds, because they bind to the
                     // connected server. If either is missing, AddItemToOPC fails with a
-                    // NullReferenceException.
+                    // NullReferenceException. The groups of a connection that dropped without a
+                    // disconnect are released first.
+                    ReadWriteGroup?.Dispose();
+                    AsyncRefrGroup?.Dispose();
                     ReadWriteGroup = new SyncIOGroup(pobjOPCServer);
 
                     var handler = new DataChangeEventHandler(DataChangeHandler);
@@ -99,6 +102,8 @@ namespace Communication.OPC
                     var host = new Host { HostName = pstrHostName };
                     ServerLCID = opcServer.Connect(host, pstrServerName);
 
+                    ReadWriteGroup?.Dispose();
+                    AsyncRefrGroup?.Dispose();
                     ReadWriteGroup = new SyncIOGroup(pobjOPCServer);
 
                     var handler = new DataChangeEventHandler(DataChangeHandler);
@@ -238,18 +243,17 @@ namespace Communication.OPC
             try
             {
                 ItemDef curItem = ReadWriteGroup.Item(pstrTagName);
-                // Remove is called only when Item returns null, so an existing item stays in the
-                // synchronous group. It is removed only from the refresh group below, using its
-                // ItemID.
-                if (curItem == null)
+                // An existing item is removed from the refresh group, using its ItemID, and then
+                // from the synchronous group.
+                if (curItem != null)
                 {
-                    ReadWriteGroup.Remove(pstrTagName);
-                    curItem = ReadWriteGroup.Item(pstrTagName);
+                    AsyncRefrGroup.Remove(curItem.OpcIDef.ItemID);
                 }
 
                 if (curItem != null)
                 {
-                    AsyncRefrGroup.Remove(curItem.OpcIDef.ItemID);
+                    ReadWriteGroup.Remove(pstrTagName);
+                    curItem = ReadWriteGroup.Item(pstrTagName);
                 }
 
 

@@ -97,7 +97,9 @@ namespace Communication.Serial
 	                }
                 }
                 pobjSerialPort.DataBits = pintDataBits;
-                switch (psnglStopBits.ToString())
+                // The invariant culture gives "1.5" on every system, also where the decimal
+                // separator is a comma.
+                switch (psnglStopBits.ToString(System.Globalization.CultureInfo.InvariantCulture))
                 {
                     case "1":
                         {

@@ -21,9 +21,9 @@ namespace Communication.TCP
             // being thrown.
             try
             {
-                // A client that is not connected is left as it is and the method still returns
-                // true.
-                if((pobjTCPClient.Connected) == true)
+                // A client whose connection dropped or never opened is closed too, so its socket
+                // is released. Only a client already released is left as it is.
+                if(pobjTCPClient.Client != null)
                 {
                     pobjTCPClient.Close();
                 }
@@ -44,8 +44,9 @@ namespace Communication.TCP
             // so callers must check the result rather than catch exceptions.
             try
             {
-                // A TcpClient cannot be connected again once closed, so both branches replace it.
-                // The parameter is passed by ref so the caller ends up holding the new instance.
+                // A TcpClient cannot be connected again once closed, so both branches close it
+                // and replace it. The parameter is passed by ref so the caller ends up holding the
+                // new instance.
                 if((pobjTCPClient.Connected) == true)
                 {
                     pobjTCPClient.Close();
@@ -53,12 +54,15 @@ namespace Communication.TCP
                 }
                 else
                 {
+                    pobjTCPClient.Close();
                     pobjTCPClient = new TcpClient();
                 }
                 pobjTCPClient.Connect(pstrIPAddress, pintPortNumber);
             }
             catch(Exception)
             {
+                // A client that failed to connect is closed as well.
+                pobjTCPClient?.Close();
                 return false;
             }
             return true;
@@ -257,7 +261,7 @@ namespace Communication.TCP
                 objNetStreamToSend.Write(bytSendArray, 0, bytSendArray.Length);
 
                 // The buffer stays 12 bytes even if fewer arrive within 5000 ms. In that case the
-                // unfilled bytes remain zero and the reply is returned unchecked.
+                // unfilled bytes remain zero.
                 intRecBufLength = 12; // query and response are identical for this function
 
                 bytReceivedBytes = null;
@@ -279,6 +283,12 @@ namespace Communication.TCP
                     {
                         System.Threading.Thread.Sleep(200);
                     }
+                }
+
+                // Check for errors
+                if ((bytReceivedBytes[0] != bytSendArray[0]) | (bytReceivedBytes[1] != bytSendArray[1]) | (bytReceivedBytes[6] != bytSendArray[6]))
+                {
+                    return null;
                 }
             }
             catch (Exception)
@@ -476,6 +486,12 @@ namespace Communication.TCP
                         System.Threading.Thread.Sleep(200);
                     }
                 }
+
+                // Check for errors
+                if ((bytReceivedBytes[0] != bytSendArray[0]) | (bytReceivedBytes[1] != bytSendArray[1]) | (bytReceivedBytes[6] != bytSendArray[6]))
+                {
+                    return null;
+                }
             }
             catch (Exception)
             {
@@ -577,6 +593,12 @@ namespace Communication.TCP
                     {
                         System.Threading.Thread.Sleep(200);
                     }
+                }
+
+                // Check for errors
+                if ((bytReceivedBytes[0] != bytSendArray[0]) | (bytReceivedBytes[1] != bytSendArray[1]) | (bytReceivedBytes[6] != bytSendArray[6]))
+                {
+                    return null;
                 }
             }
             catch (Exception)
