@@ -309,8 +309,6 @@ Public Class frmModbusSub
                                 Dim lbytCRCHigh As Byte
                                 Dim objCalc As New mcCalc
                                 clsCRC.mbus_CalcCRCBytes(_OBJRXBYTES, _OBJRXBYTES.Length - 2, lbytCRCLow, lbytCRCHigh)
-System.IO.File.AppendAllText("/tmp/dbg.txt", "read " & Tag1 & vbLf)
-System.IO.File.AppendAllText("/tmp/dbg.txt", intBytesRead & " " & mintByteToRead & " " & lbytCRCLow & " " & lbytCRCHigh & " " & BitConverter.ToString(_OBJRXBYTES) & vbLf)
                                 ' A reply that did not come in full within the wait, or whose last
                                 ' two bytes are not its CRC, is reported and nothing is listed.
                                 If intBytesRead < mintByteToRead Then
@@ -650,7 +648,6 @@ System.IO.File.AppendAllText("/tmp/dbg.txt", intBytesRead & " " & mintByteToRead
 
 
                                 Next
-System.IO.File.AppendAllText("/tmp/dbg.txt", "count " & m_objList.Count & vbLf)
 
                             Catch ex As Exception
                                 mBlnParseError = True
