@@ -248,12 +248,7 @@ namespace Communication.OPC
                 if (curItem != null)
                 {
                     AsyncRefrGroup.Remove(curItem.OpcIDef.ItemID);
-                }
-
-                if (curItem != null)
-                {
                     ReadWriteGroup.Remove(pstrTagName);
-                    curItem = ReadWriteGroup.Item(pstrTagName);
                 }
 
 

@@ -44,19 +44,11 @@ namespace Communication.TCP
             // so callers must check the result rather than catch exceptions.
             try
             {
-                // A TcpClient cannot be connected again once closed, so both branches close it
-                // and replace it. The parameter is passed by ref so the caller ends up holding the
-                // new instance.
-                if((pobjTCPClient.Connected) == true)
-                {
-                    pobjTCPClient.Close();
-                    pobjTCPClient = new TcpClient();
-                }
-                else
-                {
-                    pobjTCPClient.Close();
-                    pobjTCPClient = new TcpClient();
-                }
+                // A TcpClient cannot be connected again once closed, so the old one, connected or
+                // not, is closed and replaced. The parameter is passed by ref so the caller ends
+                // up holding the new instance.
+                pobjTCPClient.Close();
+                pobjTCPClient = new TcpClient();
                 pobjTCPClient.Connect(pstrIPAddress, pintPortNumber);
             }
             catch(Exception)
