@@ -22,13 +22,10 @@ namespace Communication
             // Entry 1 is non-zero only after the table has been filled, so this check decides
             // whether to build it. The fill is not guarded by a lock, so two threads on a fresh
             // instance may both fill it; each writes the same values.
-            if (usCRC[1] != (long) 0xC0C1) this.mbus_FillCRCTable();
+            if (usCRC[1] != 0xC0C1) this.mbus_FillCRCTable();
 
 
             lngCRC = 0xFFFF;
-
-            // FOR LOOP форложим на массив с CRC
-
 
             for (i = 1; i <= pstrBuf.Length; i++)
             {
@@ -70,7 +67,7 @@ namespace Communication
             int crc = 0;
             int i = 0;
 
-            if (usCRC[1] != (long) 0xC0C1)this.mbus_FillCRCTable();
+            if (usCRC[1] != 0xC0C1)this.mbus_FillCRCTable();
 
             crc = 0xFFFF;
             for(i = 1; i <= Strings.Len(pstrBuf); i++)
@@ -108,7 +105,7 @@ namespace Communication
             long lngCRC = 0;
             int i = 0;
 
-            if (usCRC[1] != (long) 0xC0C1) this.mbus_FillCRCTable();
+            if (usCRC[1] != 0xC0C1) this.mbus_FillCRCTable();
 
             lngCRC = 0xFFFF;
 
@@ -117,7 +114,7 @@ namespace Communication
 
                  // Values above 0xFF or negative values do not throw here; the & 0xFF on the next
                  // line discards everything but their low byte.
-                 lngD = Convert.ToInt64(iBuf[i]);
+                 lngD = iBuf[i];
 
                  lngD = (lngCRC ^ lngD) & 0xFF;
                  lngD = usCRC[lngD] & 0xFFFF ;
@@ -141,9 +138,9 @@ namespace Communication
         {
             long lngD = 0;
 
-            if (usCRC[1] != (long) 0xC0C1) this.mbus_FillCRCTable(); 
+            if (usCRC[1] != 0xC0C1) this.mbus_FillCRCTable(); 
 
-            lngD = Convert.ToInt64(iByte);
+            lngD = iByte;
 
             lngD = (lCRC ^ lngD) & 0xFF;
             lngD = usCRC[lngD] & 0xFFFF ;
@@ -171,7 +168,7 @@ namespace Communication
             try
             {
 
-            if (usCRC[1] != (long)0xC0C1)this.mbus_FillCRCTable();
+            if (usCRC[1] != 0xC0C1)this.mbus_FillCRCTable();
 
 
             crc = 0xFFFF;
