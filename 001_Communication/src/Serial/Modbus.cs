@@ -150,7 +150,7 @@ namespace Communication.Serial
         public byte[] ReadRegisterAndCoils(System.IO.Ports.SerialPort pobjSerialPort, byte pbyteSlaveAddress, UInt16 pushortStartingAddress, UInt16 pushortNoOfRegister, int pintResponseTimeout)
         {
 
-            byte[] arrbyteReceiveData = new byte[8];
+            byte[] arrbyteSendData = new byte[8];
             int intRecChar = 0;
             int intBytesRead = 0;
             byte[] arrbyteData = null;
@@ -195,25 +195,25 @@ namespace Communication.Serial
                     pushortStartingAddress = Convert.ToUInt16(pushortStartingAddress - 1);
                 }
 
-                arrbyteReceiveData[0] = Convert.ToByte(pbyteSlaveAddress);
-                arrbyteReceiveData[1] = Convert.ToByte(iSlaveFunctionCode);
-                arrbyteReceiveData[2] = Convert.ToByte(pushortStartingAddress >> 8);
-                arrbyteReceiveData[3] = Convert.ToByte(pushortStartingAddress % 256);
+                arrbyteSendData[0] = Convert.ToByte(pbyteSlaveAddress);
+                arrbyteSendData[1] = Convert.ToByte(iSlaveFunctionCode);
+                arrbyteSendData[2] = Convert.ToByte(pushortStartingAddress >> 8);
+                arrbyteSendData[3] = Convert.ToByte(pushortStartingAddress % 256);
 
 
-                arrbyteReceiveData[4] = Convert.ToByte(pushortNoOfRegister >> 8);
-                arrbyteReceiveData[5] = Convert.ToByte(pushortNoOfRegister % 256);
+                arrbyteSendData[4] = Convert.ToByte(pushortNoOfRegister >> 8);
+                arrbyteSendData[5] = Convert.ToByte(pushortNoOfRegister % 256);
 
                 // The CRC covers the six header bytes just filled and lands in bytes 6 and 7. It
                 // must be computed after every field is set.
-                mobjCRC.mbus_CalcCRCBytes(arrbyteReceiveData, 6, ref arrbyteReceiveData[6], ref arrbyteReceiveData[7]);
+                mobjCRC.mbus_CalcCRCBytes(arrbyteSendData, 6, ref arrbyteSendData[6], ref arrbyteSendData[7]);
 
                 //discard In Buffer
                 pobjSerialPort.DiscardInBuffer();
                 //discard Out Buffer
                 pobjSerialPort.DiscardOutBuffer();
 
-                pobjSerialPort.Write(arrbyteReceiveData, 0, 8);
+                pobjSerialPort.Write(arrbyteSendData, 0, 8);
 
                 switch (iSlaveFunctionCode)
                 {
@@ -275,7 +275,7 @@ namespace Communication.Serial
         public byte[] WriteSingleRegister(System.IO.Ports.SerialPort pobjSerialPort, byte pbyteSlaveAddress, UInt16 pushortStartingAddress, UInt16 pushortWriteData, int pintResponseTimeout)
         {
 
-            byte[] arrbyteReceiveData = new byte[8];
+            byte[] arrbyteSendData = new byte[8];
             int intRecChar = 0;
             int intBytesRead = 0;
             byte[] arrbyteData = null;
@@ -293,21 +293,21 @@ namespace Communication.Serial
                     pushortStartingAddress = Convert.ToUInt16(pushortStartingAddress - 1);
                 }
 
-                arrbyteReceiveData[0] = Convert.ToByte(pbyteSlaveAddress);
-                arrbyteReceiveData[1] = Convert.ToByte(iSlaveFunctionCode);
-                arrbyteReceiveData[2] = Convert.ToByte(pushortStartingAddress >> 8);
-                arrbyteReceiveData[3] = Convert.ToByte(pushortStartingAddress % 256);
-                arrbyteReceiveData[4] = Convert.ToByte(pushortWriteData >> 8);
-                arrbyteReceiveData[5] = Convert.ToByte(pushortWriteData % 256);
+                arrbyteSendData[0] = Convert.ToByte(pbyteSlaveAddress);
+                arrbyteSendData[1] = Convert.ToByte(iSlaveFunctionCode);
+                arrbyteSendData[2] = Convert.ToByte(pushortStartingAddress >> 8);
+                arrbyteSendData[3] = Convert.ToByte(pushortStartingAddress % 256);
+                arrbyteSendData[4] = Convert.ToByte(pushortWriteData >> 8);
+                arrbyteSendData[5] = Convert.ToByte(pushortWriteData % 256);
 
-                mobjCRC.mbus_CalcCRCBytes(arrbyteReceiveData, 6, ref arrbyteReceiveData[6], ref arrbyteReceiveData[7]);
+                mobjCRC.mbus_CalcCRCBytes(arrbyteSendData, 6, ref arrbyteSendData[6], ref arrbyteSendData[7]);
 
                 //discard In Buffer
                 pobjSerialPort.DiscardInBuffer();
                 //discard Out Buffer
                 pobjSerialPort.DiscardOutBuffer();
 
-                pobjSerialPort.Write(arrbyteReceiveData, 0, 8);
+                pobjSerialPort.Write(arrbyteSendData, 0, 8);
 
 
                 // Function 6 replies with an echo of the 8-byte request.
@@ -343,7 +343,7 @@ namespace Communication.Serial
         public byte[] WriteSingleCoils(System.IO.Ports.SerialPort pobjSerialPort, byte pbyteSlaveAddress, UInt16 pushortStartingAddress, bool pboolWriteData, int pintResponseTimeout)
         {
 
-            byte[] arrbyteReceiveData = new byte[8];
+            byte[] arrbyteSendData = new byte[8];
             int intRecChar = 0;
             int intBytesRead = 0;
             byte[] arrbyteData = null;
@@ -361,22 +361,22 @@ namespace Communication.Serial
                     pushortStartingAddress = Convert.ToUInt16(pushortStartingAddress - 1);
                 }
 
-                arrbyteReceiveData[0] = Convert.ToByte(pbyteSlaveAddress);
-                arrbyteReceiveData[1] = Convert.ToByte(iSlaveFunctionCode);
-                arrbyteReceiveData[2] = Convert.ToByte(pushortStartingAddress >> 8);
-                arrbyteReceiveData[3] = Convert.ToByte(pushortStartingAddress % 256);
+                arrbyteSendData[0] = Convert.ToByte(pbyteSlaveAddress);
+                arrbyteSendData[1] = Convert.ToByte(iSlaveFunctionCode);
+                arrbyteSendData[2] = Convert.ToByte(pushortStartingAddress >> 8);
+                arrbyteSendData[3] = Convert.ToByte(pushortStartingAddress % 256);
                 // Modbus takes FF 00 for ON and 00 00 for OFF in bytes 4 and 5.
-                arrbyteReceiveData[4] = Convert.ToByte(pboolWriteData ? 0xFF : 0x00);
-                arrbyteReceiveData[5] = Convert.ToByte(0);
+                arrbyteSendData[4] = Convert.ToByte(pboolWriteData ? 0xFF : 0x00);
+                arrbyteSendData[5] = Convert.ToByte(0);
 
-                mobjCRC.mbus_CalcCRCBytes(arrbyteReceiveData, 6, ref arrbyteReceiveData[6], ref arrbyteReceiveData[7]);
+                mobjCRC.mbus_CalcCRCBytes(arrbyteSendData, 6, ref arrbyteSendData[6], ref arrbyteSendData[7]);
 
                 //discard In Buffer
                 pobjSerialPort.DiscardInBuffer();
                 //discard Out Buffer
                 pobjSerialPort.DiscardOutBuffer();
 
-                pobjSerialPort.Write(arrbyteReceiveData, 0, 8);
+                pobjSerialPort.Write(arrbyteSendData, 0, 8);
 
 
                 // Function 5 replies with an echo of the 8-byte request.
@@ -414,7 +414,7 @@ namespace Communication.Serial
             // The frame holds 7 header bytes, two bytes per value and 2 CRC bytes.
             // pushortNoOfRegister and pbyteByteCount are sent exactly as given, so the caller must
             // keep them equal to the array length and twice that.
-            byte[] arrbyteReceiveData = new byte[9 + parrUshortWriteData.Length * 2];
+            byte[] arrbyteSendData = new byte[9 + parrUshortWriteData.Length * 2];
             int intRecChar = 0;
             int intBytesRead = 0;
             byte[] arrbyteData = null;
@@ -432,30 +432,30 @@ namespace Communication.Serial
                     pushortStartingAddress = Convert.ToUInt16(pushortStartingAddress - 1);
                 }
 
-                arrbyteReceiveData[0] = Convert.ToByte(pbyteSlaveAddress);
-                arrbyteReceiveData[1] = Convert.ToByte(iSlaveFunctionCode);
-                arrbyteReceiveData[2] = Convert.ToByte(pushortStartingAddress >> 8);
-                arrbyteReceiveData[3] = Convert.ToByte(pushortStartingAddress % 256);
-                arrbyteReceiveData[4] = Convert.ToByte(pushortNoOfRegister >> 8);
-                arrbyteReceiveData[5] = Convert.ToByte(pushortNoOfRegister % 256);
+                arrbyteSendData[0] = Convert.ToByte(pbyteSlaveAddress);
+                arrbyteSendData[1] = Convert.ToByte(iSlaveFunctionCode);
+                arrbyteSendData[2] = Convert.ToByte(pushortStartingAddress >> 8);
+                arrbyteSendData[3] = Convert.ToByte(pushortStartingAddress % 256);
+                arrbyteSendData[4] = Convert.ToByte(pushortNoOfRegister >> 8);
+                arrbyteSendData[5] = Convert.ToByte(pushortNoOfRegister % 256);
 
-                arrbyteReceiveData[6] = Convert.ToByte(pbyteByteCount);
+                arrbyteSendData[6] = Convert.ToByte(pbyteByteCount);
 
                 for (int i = 0; i < parrUshortWriteData.Length; i++)
                 {
                     // Each register goes out high byte first.
-                    arrbyteReceiveData[7 + 2 * i] = Convert.ToByte(parrUshortWriteData[i] >> 8);
-                    arrbyteReceiveData[8 + 2 * i] = Convert.ToByte(parrUshortWriteData[i] % 256);
+                    arrbyteSendData[7 + 2 * i] = Convert.ToByte(parrUshortWriteData[i] >> 8);
+                    arrbyteSendData[8 + 2 * i] = Convert.ToByte(parrUshortWriteData[i] % 256);
                 }
 
-                mobjCRC.mbus_CalcCRCBytes(arrbyteReceiveData, 7 + parrUshortWriteData.Length * 2, ref arrbyteReceiveData[7 + parrUshortWriteData.Length * 2], ref arrbyteReceiveData[8 + parrUshortWriteData.Length * 2]);
+                mobjCRC.mbus_CalcCRCBytes(arrbyteSendData, 7 + parrUshortWriteData.Length * 2, ref arrbyteSendData[7 + parrUshortWriteData.Length * 2], ref arrbyteSendData[8 + parrUshortWriteData.Length * 2]);
 
                 //discard In Buffer
                 pobjSerialPort.DiscardInBuffer();
                 //discard Out Buffer
                 pobjSerialPort.DiscardOutBuffer();
 
-                pobjSerialPort.Write(arrbyteReceiveData, 0, arrbyteReceiveData.Length);
+                pobjSerialPort.Write(arrbyteSendData, 0, arrbyteSendData.Length);
 
 
                 // Function 16 replies with slave, function, start address, quantity and CRC, which
@@ -493,7 +493,7 @@ namespace Communication.Serial
 
             // Each float takes two registers, so the caller's register count should be twice the
             // array length and the byte count four times it.
-            byte[] arrbyteReceiveData = new byte[9 + parrFloatWriteData.Length * 4];
+            byte[] arrbyteSendData = new byte[9 + parrFloatWriteData.Length * 4];
             int intRecChar = 0;
             int intBytesRead = 0;
             byte[] arrbyteData = null;
@@ -511,14 +511,14 @@ namespace Communication.Serial
                     pushortStartingAddress = Convert.ToUInt16(pushortStartingAddress - 1);
                 }
 
-                arrbyteReceiveData[0] = Convert.ToByte(pbyteSlaveAddress);
-                arrbyteReceiveData[1] = Convert.ToByte(iSlaveFunctionCode);
-                arrbyteReceiveData[2] = Convert.ToByte(pushortStartingAddress >> 8);
-                arrbyteReceiveData[3] = Convert.ToByte(pushortStartingAddress % 256);
-                arrbyteReceiveData[4] = Convert.ToByte(pushortNoOfRegister >> 8);
-                arrbyteReceiveData[5] = Convert.ToByte(pushortNoOfRegister % 256);
+                arrbyteSendData[0] = Convert.ToByte(pbyteSlaveAddress);
+                arrbyteSendData[1] = Convert.ToByte(iSlaveFunctionCode);
+                arrbyteSendData[2] = Convert.ToByte(pushortStartingAddress >> 8);
+                arrbyteSendData[3] = Convert.ToByte(pushortStartingAddress % 256);
+                arrbyteSendData[4] = Convert.ToByte(pushortNoOfRegister >> 8);
+                arrbyteSendData[5] = Convert.ToByte(pushortNoOfRegister % 256);
 
-                arrbyteReceiveData[6] = Convert.ToByte(pbyteByteCount);
+                arrbyteSendData[6] = Convert.ToByte(pbyteByteCount);
 
                 for (int i = 0; i < parrFloatWriteData.Length; i++)
                 {
@@ -526,20 +526,20 @@ namespace Communication.Serial
                     // 1,0,3,2 sends the low 16-bit word first, each word high byte first. For
                     // example 1.0f (0x3F800000) goes out as 00 00 3F 80.
                     byte[] _data = BitConverter.GetBytes(parrFloatWriteData[i]);
-                    arrbyteReceiveData[7 + 4 * i] = _data[1];
-                    arrbyteReceiveData[8 + 4 * i] = _data[0];
-                    arrbyteReceiveData[9 + 4 * i] = _data[3];
-                    arrbyteReceiveData[10 + 4 * i] = _data[2];
+                    arrbyteSendData[7 + 4 * i] = _data[1];
+                    arrbyteSendData[8 + 4 * i] = _data[0];
+                    arrbyteSendData[9 + 4 * i] = _data[3];
+                    arrbyteSendData[10 + 4 * i] = _data[2];
                 }
 
-                mobjCRC.mbus_CalcCRCBytes(arrbyteReceiveData, 7 + parrFloatWriteData.Length * 4, ref arrbyteReceiveData[7 + parrFloatWriteData.Length * 4], ref arrbyteReceiveData[8 + parrFloatWriteData.Length * 4]);
+                mobjCRC.mbus_CalcCRCBytes(arrbyteSendData, 7 + parrFloatWriteData.Length * 4, ref arrbyteSendData[7 + parrFloatWriteData.Length * 4], ref arrbyteSendData[8 + parrFloatWriteData.Length * 4]);
 
                 //discard In Buffer
                 pobjSerialPort.DiscardInBuffer();
                 //discard Out Buffer
                 pobjSerialPort.DiscardOutBuffer();
 
-                pobjSerialPort.Write(arrbyteReceiveData, 0, arrbyteReceiveData.Length);
+                pobjSerialPort.Write(arrbyteSendData, 0, arrbyteSendData.Length);
 
 
                 intExpLength = 8;
@@ -578,7 +578,7 @@ namespace Communication.Serial
             // bytes. The frame and CRC position are sized from the count, not from the bool array.
             int dataLength = Convert.ToInt32(Math.Ceiling(Convert.ToDouble(Convert.ToDouble(pushortNoOfRegister) / 8)));
 
-            byte[] arrbyteReceiveData = new byte[9 + dataLength];
+            byte[] arrbyteSendData = new byte[9 + dataLength];
             int intRecChar = 0;
             int intBytesRead = 0;
             byte[] arrbyteData = null;
@@ -596,30 +596,30 @@ namespace Communication.Serial
                     pushortStartingAddress = Convert.ToUInt16(pushortStartingAddress - 1);
                 }
 
-                arrbyteReceiveData[0] = Convert.ToByte(pbyteSlaveAddress);
-                arrbyteReceiveData[1] = Convert.ToByte(iSlaveFunctionCode);
-                arrbyteReceiveData[2] = Convert.ToByte(pushortStartingAddress >> 8);
-                arrbyteReceiveData[3] = Convert.ToByte(pushortStartingAddress % 256);
-                arrbyteReceiveData[4] = Convert.ToByte(pushortNoOfRegister >> 8);
-                arrbyteReceiveData[5] = Convert.ToByte(pushortNoOfRegister % 256);
-                arrbyteReceiveData[6] = Convert.ToByte(pbyteByteCount);
+                arrbyteSendData[0] = Convert.ToByte(pbyteSlaveAddress);
+                arrbyteSendData[1] = Convert.ToByte(iSlaveFunctionCode);
+                arrbyteSendData[2] = Convert.ToByte(pushortStartingAddress >> 8);
+                arrbyteSendData[3] = Convert.ToByte(pushortStartingAddress % 256);
+                arrbyteSendData[4] = Convert.ToByte(pushortNoOfRegister >> 8);
+                arrbyteSendData[5] = Convert.ToByte(pushortNoOfRegister % 256);
+                arrbyteSendData[6] = Convert.ToByte(pbyteByteCount);
 
                 // BitArray puts the first bool in bit 0 of the first byte, which is the
                 // low-bit-first coil order. The array should hold no more than pushortNoOfRegister
                 // entries, or its bytes run into the CRC slots.
                 BitArray _ba = new BitArray(parrboolWriteData);
-                _ba.CopyTo(arrbyteReceiveData, 7);
+                _ba.CopyTo(arrbyteSendData, 7);
 
                 // The CRC is computed after the coil bytes are copied, so it overwrites whatever
                 // those slots held.
-                mobjCRC.mbus_CalcCRCBytes(arrbyteReceiveData, 7 + dataLength, ref arrbyteReceiveData[7 + dataLength], ref arrbyteReceiveData[8 + dataLength]);
+                mobjCRC.mbus_CalcCRCBytes(arrbyteSendData, 7 + dataLength, ref arrbyteSendData[7 + dataLength], ref arrbyteSendData[8 + dataLength]);
 
                 //discard In Buffer
                 pobjSerialPort.DiscardInBuffer();
                 //discard Out Buffer
                 pobjSerialPort.DiscardOutBuffer();
 
-                pobjSerialPort.Write(arrbyteReceiveData, 0, arrbyteReceiveData.Length);
+                pobjSerialPort.Write(arrbyteSendData, 0, arrbyteSendData.Length);
 
                 // Function 15 also replies with an 8-byte header echo plus CRC.
                 intExpLength = 8;
