@@ -39,7 +39,6 @@ namespace Communication.OPC
                 {
                     pobjOPCServer = new OpcServer();
 
-                    OpcServer opcServer = pobjOPCServer;
                     var host = new Host
                     {
                         HostName = pstrHostName,
@@ -47,7 +46,7 @@ namespace Communication.OPC
                         UserName = pstrUserName,
                         Password = pstrPassword
                     };
-                    ServerLCID = opcServer.Connect(host, pstrServerName);
+                    ServerLCID = pobjOPCServer.Connect(host, pstrServerName);
 
                     // Both groups must be created after Connect succeeds, because they bind to the
                     // connected server. If either is missing, AddItemToOPC fails with a
@@ -98,9 +97,8 @@ namespace Communication.OPC
                 {
                     pobjOPCServer = new OpcServer();
 
-                    OpcServer opcServer = pobjOPCServer;
                     var host = new Host { HostName = pstrHostName };
-                    ServerLCID = opcServer.Connect(host, pstrServerName);
+                    ServerLCID = pobjOPCServer.Connect(host, pstrServerName);
 
                     ReadWriteGroup?.Dispose();
                     AsyncRefrGroup?.Dispose();

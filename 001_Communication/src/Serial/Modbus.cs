@@ -195,7 +195,7 @@ namespace Communication.Serial
                     pushortStartingAddress = Convert.ToUInt16(pushortStartingAddress - 1);
                 }
 
-                arrbyteSendData[0] = Convert.ToByte(pbyteSlaveAddress);
+                arrbyteSendData[0] = pbyteSlaveAddress;
                 arrbyteSendData[1] = Convert.ToByte(iSlaveFunctionCode);
                 arrbyteSendData[2] = Convert.ToByte(pushortStartingAddress >> 8);
                 arrbyteSendData[3] = Convert.ToByte(pushortStartingAddress % 256);
@@ -229,13 +229,12 @@ namespace Communication.Serial
                         // A coil or input reply packs eight bits per byte, rounded up, plus the
                         // same five framing bytes. For example 10 coils give ceil(10/8)+5 = 7
                         // bytes.
-                        intExpLength = Convert.ToInt32(Math.Ceiling(Convert.ToDouble(Convert.ToDouble(pushortNoOfRegister) / 8))) + 5;
+                        intExpLength = Convert.ToInt32(Math.Ceiling(Convert.ToDouble(pushortNoOfRegister) / 8)) + 5;
                         break;
                     default:
                         intExpLength = pushortNoOfRegister * 2 + 5;
                         break;
                 }
-                arrbyteData = null;
                 arrbyteData = new byte[intExpLength];
 
                 intRecChar = 0;
@@ -293,7 +292,7 @@ namespace Communication.Serial
                     pushortStartingAddress = Convert.ToUInt16(pushortStartingAddress - 1);
                 }
 
-                arrbyteSendData[0] = Convert.ToByte(pbyteSlaveAddress);
+                arrbyteSendData[0] = pbyteSlaveAddress;
                 arrbyteSendData[1] = Convert.ToByte(iSlaveFunctionCode);
                 arrbyteSendData[2] = Convert.ToByte(pushortStartingAddress >> 8);
                 arrbyteSendData[3] = Convert.ToByte(pushortStartingAddress % 256);
@@ -312,7 +311,6 @@ namespace Communication.Serial
 
                 // Function 6 replies with an echo of the 8-byte request.
                 intExpLength = 8;
-                arrbyteData = null;
                 arrbyteData = new byte[intExpLength];
 
                 intRecChar = 0;
@@ -361,13 +359,13 @@ namespace Communication.Serial
                     pushortStartingAddress = Convert.ToUInt16(pushortStartingAddress - 1);
                 }
 
-                arrbyteSendData[0] = Convert.ToByte(pbyteSlaveAddress);
+                arrbyteSendData[0] = pbyteSlaveAddress;
                 arrbyteSendData[1] = Convert.ToByte(iSlaveFunctionCode);
                 arrbyteSendData[2] = Convert.ToByte(pushortStartingAddress >> 8);
                 arrbyteSendData[3] = Convert.ToByte(pushortStartingAddress % 256);
                 // Modbus takes FF 00 for ON and 00 00 for OFF in bytes 4 and 5.
                 arrbyteSendData[4] = Convert.ToByte(pboolWriteData ? 0xFF : 0x00);
-                arrbyteSendData[5] = Convert.ToByte(0);
+                arrbyteSendData[5] = 0;
 
                 mobjCRC.mbus_CalcCRCBytes(arrbyteSendData, 6, ref arrbyteSendData[6], ref arrbyteSendData[7]);
 
@@ -381,7 +379,6 @@ namespace Communication.Serial
 
                 // Function 5 replies with an echo of the 8-byte request.
                 intExpLength = 8;
-                arrbyteData = null;
                 arrbyteData = new byte[intExpLength];
 
                 intRecChar = 0;
@@ -432,14 +429,14 @@ namespace Communication.Serial
                     pushortStartingAddress = Convert.ToUInt16(pushortStartingAddress - 1);
                 }
 
-                arrbyteSendData[0] = Convert.ToByte(pbyteSlaveAddress);
+                arrbyteSendData[0] = pbyteSlaveAddress;
                 arrbyteSendData[1] = Convert.ToByte(iSlaveFunctionCode);
                 arrbyteSendData[2] = Convert.ToByte(pushortStartingAddress >> 8);
                 arrbyteSendData[3] = Convert.ToByte(pushortStartingAddress % 256);
                 arrbyteSendData[4] = Convert.ToByte(pushortNoOfRegister >> 8);
                 arrbyteSendData[5] = Convert.ToByte(pushortNoOfRegister % 256);
 
-                arrbyteSendData[6] = Convert.ToByte(pbyteByteCount);
+                arrbyteSendData[6] = pbyteByteCount;
 
                 for (int i = 0; i < parrUshortWriteData.Length; i++)
                 {
@@ -461,7 +458,6 @@ namespace Communication.Serial
                 // Function 16 replies with slave, function, start address, quantity and CRC, which
                 // is 8 bytes.
                 intExpLength = 8;
-                arrbyteData = null;
                 arrbyteData = new byte[intExpLength];
 
                 intRecChar = 0;
@@ -511,14 +507,14 @@ namespace Communication.Serial
                     pushortStartingAddress = Convert.ToUInt16(pushortStartingAddress - 1);
                 }
 
-                arrbyteSendData[0] = Convert.ToByte(pbyteSlaveAddress);
+                arrbyteSendData[0] = pbyteSlaveAddress;
                 arrbyteSendData[1] = Convert.ToByte(iSlaveFunctionCode);
                 arrbyteSendData[2] = Convert.ToByte(pushortStartingAddress >> 8);
                 arrbyteSendData[3] = Convert.ToByte(pushortStartingAddress % 256);
                 arrbyteSendData[4] = Convert.ToByte(pushortNoOfRegister >> 8);
                 arrbyteSendData[5] = Convert.ToByte(pushortNoOfRegister % 256);
 
-                arrbyteSendData[6] = Convert.ToByte(pbyteByteCount);
+                arrbyteSendData[6] = pbyteByteCount;
 
                 for (int i = 0; i < parrFloatWriteData.Length; i++)
                 {
@@ -543,7 +539,6 @@ namespace Communication.Serial
 
 
                 intExpLength = 8;
-                arrbyteData = null;
                 arrbyteData = new byte[intExpLength];
 
                 intRecChar = 0;
@@ -576,7 +571,7 @@ namespace Communication.Serial
             
             // This is the number of packed coil bytes, rounded up. For example 10 coils need 2
             // bytes. The frame and CRC position are sized from the count, not from the bool array.
-            int dataLength = Convert.ToInt32(Math.Ceiling(Convert.ToDouble(Convert.ToDouble(pushortNoOfRegister) / 8)));
+            int dataLength = Convert.ToInt32(Math.Ceiling(Convert.ToDouble(pushortNoOfRegister) / 8));
 
             byte[] arrbyteSendData = new byte[9 + dataLength];
             int intRecChar = 0;
@@ -596,13 +591,13 @@ namespace Communication.Serial
                     pushortStartingAddress = Convert.ToUInt16(pushortStartingAddress - 1);
                 }
 
-                arrbyteSendData[0] = Convert.ToByte(pbyteSlaveAddress);
+                arrbyteSendData[0] = pbyteSlaveAddress;
                 arrbyteSendData[1] = Convert.ToByte(iSlaveFunctionCode);
                 arrbyteSendData[2] = Convert.ToByte(pushortStartingAddress >> 8);
                 arrbyteSendData[3] = Convert.ToByte(pushortStartingAddress % 256);
                 arrbyteSendData[4] = Convert.ToByte(pushortNoOfRegister >> 8);
                 arrbyteSendData[5] = Convert.ToByte(pushortNoOfRegister % 256);
-                arrbyteSendData[6] = Convert.ToByte(pbyteByteCount);
+                arrbyteSendData[6] = pbyteByteCount;
 
                 // BitArray puts the first bool in bit 0 of the first byte, which is the
                 // low-bit-first coil order. The array should hold no more than pushortNoOfRegister
@@ -623,7 +618,6 @@ namespace Communication.Serial
 
                 // Function 15 also replies with an 8-byte header echo plus CRC.
                 intExpLength = 8;
-                arrbyteData = null;
                 arrbyteData = new byte[intExpLength];
 
                 intRecChar = 0;

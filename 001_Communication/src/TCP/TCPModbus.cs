@@ -122,7 +122,7 @@ namespace Communication.TCP
                 bytSendArray[4] = Convert.ToByte(intLength >> 8);
                 bytSendArray[5] = Convert.ToByte(intLength % 256);
                 
-                bytSendArray[6] = Convert.ToByte(pbyteSlaveAddress);
+                bytSendArray[6] = pbyteSlaveAddress;
 
                 bytSendArray[7] = Convert.ToByte(intFunctionCode);
 
@@ -146,7 +146,7 @@ namespace Communication.TCP
 
                     case 1:
                     case 2:
-                        intRecBufLength = Convert.ToInt32(Math.Ceiling(Convert.ToDouble(Convert.ToDouble(pushortNoOfRegister)/ 8 ))) + 9;
+                        intRecBufLength = Convert.ToInt32(Math.Ceiling(Convert.ToDouble(pushortNoOfRegister)/ 8 )) + 9;
                         break;
 
                     default:
@@ -154,7 +154,6 @@ namespace Communication.TCP
                         break;
                 }
 
-                bytReceivedBytes = null;
                 bytReceivedBytes = new byte[intRecBufLength];
              
                 intReadBytes = 0;
@@ -240,7 +239,7 @@ namespace Communication.TCP
                 bytSendArray[4] = Convert.ToByte(intLength >> 8);
                 bytSendArray[5] = Convert.ToByte(intLength % 256);
                 
-                bytSendArray[6] = Convert.ToByte(pbyteSlaveAddress);
+                bytSendArray[6] = pbyteSlaveAddress;
 
                 bytSendArray[7] = Convert.ToByte(intFunctionCode);
 
@@ -256,7 +255,6 @@ namespace Communication.TCP
                 // unfilled bytes remain zero.
                 intRecBufLength = 12; // query and response are identical for this function
 
-                bytReceivedBytes = null;
                 bytReceivedBytes = new byte[intRecBufLength];
 
                 intReadBytes = 0;
@@ -333,7 +331,7 @@ namespace Communication.TCP
                 bytSendArray[4] = Convert.ToByte(intLength >> 8);
                 bytSendArray[5] = Convert.ToByte(intLength % 256);
 
-                bytSendArray[6] = Convert.ToByte(pbyteSlaveAddress);
+                bytSendArray[6] = pbyteSlaveAddress;
 
                 bytSendArray[7] = Convert.ToByte(intFunctionCode);
 
@@ -342,7 +340,7 @@ namespace Communication.TCP
 
                 // Modbus requires "FF00" for "True" and "0000" for "False" in this field
                 bytSendArray[10] = Convert.ToByte(pboolWriteData ? 0xFF : 0x00);
-                bytSendArray[11] = Convert.ToByte(0x00);
+                bytSendArray[11] = 0x00;
 
                 objNetStreamToSend.Write(bytSendArray, 0, bytSendArray.Length);
 
@@ -350,7 +348,6 @@ namespace Communication.TCP
                 // and unit id can be compared below.
                 intRecBufLength = 12; // query and response are identical for this function
 
-                bytReceivedBytes = null;
                 bytReceivedBytes = new byte[intRecBufLength];
 
                 intReadBytes = 0;
@@ -431,7 +428,7 @@ namespace Communication.TCP
                 bytSendArray[4] = Convert.ToByte(intLength >> 8);
                 bytSendArray[5] = Convert.ToByte(intLength % 256);
                 
-                bytSendArray[6] = Convert.ToByte(pbyteSlaveAddress);
+                bytSendArray[6] = pbyteSlaveAddress;
 
                 bytSendArray[7] = Convert.ToByte(intFunctionCode);
 
@@ -444,7 +441,7 @@ namespace Communication.TCP
                 bytSendArray[10] = Convert.ToByte(pushortNoOfRegister >> 8);
                 bytSendArray[11] = Convert.ToByte(pushortNoOfRegister % 256);
 
-                bytSendArray[12] = Convert.ToByte(pbyteByteCount);
+                bytSendArray[12] = pbyteByteCount;
 
                 for (int i = 0; i < parrUshortWriteData.Length; i ++)
                 {
@@ -458,7 +455,6 @@ namespace Communication.TCP
                 // which is 12 bytes.
                 intRecBufLength = 12;
 
-                bytReceivedBytes = null;
                 bytReceivedBytes = new byte[intRecBufLength];
 
                 intReadBytes = 0;
@@ -537,7 +533,7 @@ namespace Communication.TCP
                 bytSendArray[4] = Convert.ToByte(intLength >> 8);
                 bytSendArray[5] = Convert.ToByte(intLength % 256);
                 
-                bytSendArray[6] = Convert.ToByte(pbyteSlaveAddress);
+                bytSendArray[6] = pbyteSlaveAddress;
 
                 bytSendArray[7] = Convert.ToByte(intFunctionCode);
 
@@ -547,7 +543,7 @@ namespace Communication.TCP
                 bytSendArray[10] = Convert.ToByte(pushortNoOfRegister >> 8);
                 bytSendArray[11] = Convert.ToByte(pushortNoOfRegister % 256);
 
-                bytSendArray[12] = Convert.ToByte(pbyteByteCount);
+                bytSendArray[12] = pbyteByteCount;
 
                 for (int i = 0; i < parrFloatWriteData.Length; i ++)
                 {
@@ -556,17 +552,16 @@ namespace Communication.TCP
                     // low word first, with each word high byte first. For example, 1.0f
                     // (0x3F800000) comes out as 00 00 80 3F and is sent as 00 00 3F 80.
                     Byte[] bytFloat = BitConverter.GetBytes(parrFloatWriteData[i]);
-                    bytSendArray[13 + (4 * i)] = (byte)bytFloat[1];
-                    bytSendArray[14 + (4 * i)] = (byte)bytFloat[0];
-                    bytSendArray[15 + (4 * i)] = (byte)bytFloat[3];
-                    bytSendArray[16 + (4 * i)] = (byte)bytFloat[2];
+                    bytSendArray[13 + (4 * i)] = bytFloat[1];
+                    bytSendArray[14 + (4 * i)] = bytFloat[0];
+                    bytSendArray[15 + (4 * i)] = bytFloat[3];
+                    bytSendArray[16 + (4 * i)] = bytFloat[2];
                 }
 
                 objNetStreamToSend.Write(bytSendArray, 0, bytSendArray.Length);
 
                 intRecBufLength = 12;
 
-                bytReceivedBytes = null;
                 bytReceivedBytes = new byte[intRecBufLength];
 
                 intReadBytes = 0;
@@ -608,7 +603,7 @@ namespace Communication.TCP
         {
             // Coils are packed eight to a byte, rounded up, so 10 coils need 2 data bytes and a
             // length field of 7+2 = 9.
-            Int32 intNoOfByteForCoils = Convert.ToInt32(Math.Ceiling(Convert.ToDouble(Convert.ToDouble(pushortNoOfRegister) / 8)));
+            Int32 intNoOfByteForCoils = Convert.ToInt32(Math.Ceiling(Convert.ToDouble(pushortNoOfRegister) / 8));
             byte[] bytSendArray = new byte[13 + intNoOfByteForCoils]; 
             int intBytes;
             int intReadBytes = 0;
@@ -645,13 +640,13 @@ namespace Communication.TCP
                 bytSendArray[4] = Convert.ToByte(intLength >> 8);
                 bytSendArray[5] = Convert.ToByte(intLength % 256);
                 
-                bytSendArray[6] = Convert.ToByte(pbyteSlaveAddress);
+                bytSendArray[6] = pbyteSlaveAddress;
                 bytSendArray[7] = Convert.ToByte(intFunctionCode);
                 bytSendArray[8] = Convert.ToByte(pushortStartingAddress >> 8);
                 bytSendArray[9] = Convert.ToByte(pushortStartingAddress % 256);
                 bytSendArray[10] = Convert.ToByte(pushortNoOfRegister >> 8);
                 bytSendArray[11] = Convert.ToByte(pushortNoOfRegister % 256);
-                bytSendArray[12] = Convert.ToByte(pbyteByteCount);
+                bytSendArray[12] = pbyteByteCount;
 
                 // BitArray stores the first bool in the lowest bit of the first byte, which is the
                 // order function 15 expects. CopyTo throws an ArgumentException if the bool array
@@ -663,7 +658,6 @@ namespace Communication.TCP
 
                 intRecBufLength = 12;
 
-                bytReceivedBytes = null;
                 bytReceivedBytes = new byte[intRecBufLength];
 
                 intReadBytes = 0;
