@@ -83,13 +83,13 @@ Public Class frmModbusMain
         ' These checks run for a TCP connect only; a serial connect leaves the IP address and
         ' port blank.
         If cmbConnectionType.SelectedIndex = 1 AndAlso txtIPAddress.Text = "" Then
-            Dim msg As String = MessageBox.Show("IP address cant be blank", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show("IP address cant be blank", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         ElseIf cmbConnectionType.SelectedIndex = 1 AndAlso Not regexIPAddress.IsMatch(txtIPAddress.Text) Then
-            Dim msg As String = MessageBox.Show("The IP address is not in correct format", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show("The IP address is not in correct format", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         ElseIf cmbConnectionType.SelectedIndex = 1 AndAlso txtServicePort.Text = "" Then
-            Dim msg As String = MessageBox.Show("Port cant be blank", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show("Port cant be blank", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         ElseIf cmbConnectionType.SelectedIndex = 1 AndAlso Not regexPort.IsMatch(txtServicePort.Text) Then
-            Dim msg As String = MessageBox.Show("The Port is not in correct format", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show("The Port is not in correct format", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Else
             Try
                 gstrConnectionType = cmbConnectionType.SelectedItem
@@ -119,15 +119,15 @@ Public Class frmModbusMain
                         ' The same button opens a closed port and closes an open one.
                         If Not (objSerialPort.IsOpen()) Then
                             objSerialPort.Open()
-                            Dim msg As String = MessageBox.Show(" Serial Port Connection Open", "Serial Port", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                            MessageBox.Show(" Serial Port Connection Open", "Serial Port", MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Else
                             If objSerialPort.IsOpen() Then
                                 objSerialPort.Close()
-                                Dim msg As String = MessageBox.Show("Serial Port Connection Close", "Serial Port", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                                MessageBox.Show("Serial Port Connection Close", "Serial Port", MessageBoxButtons.OK, MessageBoxIcon.Information)
                             End If
                         End If
                     Catch ex As Exception
-                        Dim msg As String = MessageBox.Show(("Connection Error: " + ex.Message), "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        MessageBox.Show(("Connection Error: " + ex.Message), "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         ' After a failed attempt the main window offers Connect again.
                         frmModbusSub.ConnectToolStripMenuItem.Enabled = True
                         frmModbusSub.DisconnectToolStripMenuItem.Enabled = False
@@ -142,22 +142,22 @@ Public Class frmModbusMain
                             _LobjTCPPort = New TcpClient
                             _LobjTCPPort.Connect(m_strIPAddress, m_intPortNo)
                             _LObjNetworkStream = _LobjTCPPort.GetStream()
-                            Dim msg As String = MessageBox.Show(" TCP Connection Open", "TCP", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                            MessageBox.Show(" TCP Connection Open", "TCP", MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Else
                             If _LobjTCPPort.Connected Then
                                 _LObjNetworkStream.Close()
                                 _LobjTCPPort.Close()
-                                Dim msg As String = MessageBox.Show("TCP Connection Close", "TCP", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                                MessageBox.Show("TCP Connection Close", "TCP", MessageBoxButtons.OK, MessageBoxIcon.Information)
                             End If
                         End If
                     Catch ex As Exception
-                        Dim msg As String = MessageBox.Show("TCP Connection Error:" + ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        MessageBox.Show("TCP Connection Error:" + ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         frmModbusSub.ConnectToolStripMenuItem.Enabled = True
                         frmModbusSub.DisconnectToolStripMenuItem.Enabled = False
                     End Try
                 End If
             Catch ex As Exception
-                Dim msg As String = MessageBox.Show("Error:" + ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show("Error:" + ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
             ' The form is hidden, not closed, after every attempt, including a failed one, so
             ' field values survive to the next showing and FormClosed is not raised.

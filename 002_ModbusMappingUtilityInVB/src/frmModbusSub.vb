@@ -125,12 +125,12 @@ Public Class frmModbusSub
         ConnectToolStripMenuItem.Enabled = True
         If objSerialPort.IsOpen Then
             objSerialPort.Close()
-            Dim objmsg As String = MessageBox.Show("Serial Port Connection Close", "Serial Port", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show("Serial Port Connection Close", "Serial Port", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
         If _LobjTCPPort.Connected Then
             _LObjNetworkStream.Close()
             _LobjTCPPort.Close()
-            Dim objMSG1 As String = MessageBox.Show("TCP Connection Close", "TCP", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show("TCP Connection Close", "TCP", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
         btnRead1.Enabled = False
         txtDeviceAddress.Clear()
@@ -160,17 +160,17 @@ Public Class frmModbusSub
         Dim RegLen As Regex = New Regex("^[0-9]")
 
         If txtDeviceAddress.Text = "" Then
-            Dim msg As String = System.Windows.Forms.MessageBox.Show("Device Address cant be blank", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            System.Windows.Forms.MessageBox.Show("Device Address cant be blank", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         ElseIf reg.IsMatch(txtDeviceAddress.Text) = False Then
-            Dim msg As String = System.Windows.Forms.MessageBox.Show("The Device Address is not in correct format", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            System.Windows.Forms.MessageBox.Show("The Device Address is not in correct format", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         ElseIf txtDeviceID.Text = "" Then
-            Dim msg As String = System.Windows.Forms.MessageBox.Show("Device ID cant be blank", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            System.Windows.Forms.MessageBox.Show("Device ID cant be blank", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         ElseIf Regdeviceid.IsMatch(txtDeviceID.Text) = False Then
-            Dim msgbox As String = System.Windows.Forms.MessageBox.Show("The Device ID is not in correct format", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            System.Windows.Forms.MessageBox.Show("The Device ID is not in correct format", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         ElseIf txtLength.Text = "" Then
-            Dim msg As String = System.Windows.Forms.MessageBox.Show("Length cant be blank", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            System.Windows.Forms.MessageBox.Show("Length cant be blank", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         ElseIf RegLen.IsMatch(txtLength.Text) = False Then
-            Dim msg As String = System.Windows.Forms.MessageBox.Show("The Length is not in correct format", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            System.Windows.Forms.MessageBox.Show("The Length is not in correct format", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Else
 
             Try
@@ -312,10 +312,10 @@ Public Class frmModbusSub
                                 ' A reply that did not come in full within the wait, or whose last
                                 ' two bytes are not its CRC, is reported and nothing is listed.
                                 If intBytesRead < mintByteToRead Then
-                                    Dim lstrReplyMsg As String = System.Windows.Forms.MessageBox.Show("No complete reply from the device", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                    System.Windows.Forms.MessageBox.Show("No complete reply from the device", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                     Exit Try
                                 ElseIf lbytCRCLow <> _OBJRXBYTES(_OBJRXBYTES.Length - 2) Or lbytCRCHigh <> _OBJRXBYTES(_OBJRXBYTES.Length - 1) Then
-                                    Dim lstrReplyMsg As String = System.Windows.Forms.MessageBox.Show("The reply failed its CRC check", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                    System.Windows.Forms.MessageBox.Show("The reply failed its CRC check", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                     Exit Try
                                 End If
                                 Dim dt As DateTime = Now
@@ -653,7 +653,7 @@ Public Class frmModbusSub
                                 mBlnParseError = True
                             End Try
                         Catch ex As Exception
-                            Dim lstrMsg As String = System.Windows.Forms.MessageBox.Show("Error:" & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            System.Windows.Forms.MessageBox.Show("Error:" & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End Try
                     Case "tcp"
                         Try
@@ -758,7 +758,7 @@ Public Class frmModbusSub
                                 ' A reply that did not come in full within the wait is reported and
                                 ' nothing is listed.
                                 If intTotalByteRead < mintByteToRead Then
-                                    Dim lstrReplyMsg As String = System.Windows.Forms.MessageBox.Show("No complete reply from the device", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                    System.Windows.Forms.MessageBox.Show("No complete reply from the device", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                     Exit Try
                                 End If
                                 Dim dt As DateTime = Now
@@ -1118,12 +1118,12 @@ Public Class frmModbusSub
                                 mBlnParseError = True
                             End Try
                         Catch ex As Exception
-                            Dim lstrMssg As String = System.Windows.Forms.MessageBox.Show("Error:" & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            System.Windows.Forms.MessageBox.Show("Error:" & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End Try
                     ' gstrConnectionType is matched case-insensitively. Anything other than
                     ' "serial" or "tcp" shows a warning, and the empty list is displayed.
                     Case Else
-                        Dim lstrMsgret As String = System.Windows.Forms.MessageBox.Show("Invalid Connection Type", "Invalid Connection", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                        System.Windows.Forms.MessageBox.Show("Invalid Connection Type", "Invalid Connection", MessageBoxButtons.OK, MessageBoxIcon.Warning)
 
                 End Select
                 ' This runs after either branch, including a failed one, and lists whatever
@@ -1187,7 +1187,7 @@ Public Class frmModbusSub
 
                     Next
                 Catch ex As Exception
-                    Dim lstrMssg = MessageBox.Show("Error:" & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    MessageBox.Show("Error:" & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
                 End Try
 
@@ -1198,7 +1198,7 @@ Public Class frmModbusSub
                 ' This lets the window repaint before the handler returns.
                 Application.DoEvents()
             Catch ex As Exception
-                Dim lstrMsg As String = System.Windows.Forms.MessageBox.Show("Error:" & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                System.Windows.Forms.MessageBox.Show("Error:" & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
         End If
     End Sub
