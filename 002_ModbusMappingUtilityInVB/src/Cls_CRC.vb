@@ -14,7 +14,7 @@ Public Class Cls_CRC
     Dim usCRC(255) As Long
 
     Public Function mbus_CalcCRCString(pstrBuf As String) As String
-        Dim i, nSize As Integer
+        Dim i As Integer
         Dim iBuf As Long
         Dim lCRC As Long
         ' Entry 0 is zero in the filled table as well, so entry 1 is the marker that tells whether

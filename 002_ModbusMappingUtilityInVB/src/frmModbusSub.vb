@@ -251,7 +251,6 @@ Public Class frmModbusSub
                                 Case Else
                                     mintByteToRead = NofRegister * 2 + 5
                             End Select
-                            Dim IntI As Integer = 0
 
                             'Clear buffer and send 8 byte data on serial port for poll the device 
                             objSerialPort.DiscardInBuffer()
@@ -294,20 +293,8 @@ Public Class frmModbusSub
                             'process Data in Byte array 
                             Try
 
-                                Dim lstrByte1 As String = ""
-                                Dim strWord21short As String = ""
-                                Dim strWord12signed As String = ""
-                                Dim strFloat_2143 As String = ""
-                                Dim strByteNumber As String = ""
-
-                                ' Every decoded value below passes through this Double before it
-                                ' reaches the record, so 32-bit integers and doubles keep all their
-                                ' digits.
-                                Dim Float1234 As Double
-
                                 Dim lbytCRCLow As Byte
                                 Dim lbytCRCHigh As Byte
-                                Dim objCalc As New mcCalc
                                 clsCRC.mbus_CalcCRCBytes(_OBJRXBYTES, _OBJRXBYTES.Length - 2, lbytCRCLow, lbytCRCHigh)
                                 ' A reply that did not come in full within the wait, or whose last
                                 ' two bytes are not its CRC, is reported and nothing is listed.
@@ -365,20 +352,16 @@ Public Class frmModbusSub
                                         'parse 16 bit data 
                                         lByte_12(0) = _OBJRXBYTES(i)
                                         lByte_12(1) = _OBJRXBYTES(i + 1)
-                                        Float1234 = BitConverter.ToUInt16(lByte_12, 0)
                                         m_SbCSVLinetemp.Append(",Word12 Direct")
-                                        objCsvRecord.Word12Direct = Float1234
+                                        objCsvRecord.Word12Direct = BitConverter.ToUInt16(lByte_12, 0)
                                         lByte_21(0) = _OBJRXBYTES(i + 1)
                                         lByte_21(1) = _OBJRXBYTES(i)
-                                        Float1234 = BitConverter.ToUInt16(lByte_21, 0)
                                         m_SbCSVLinetemp.Append(",Word21")
-                                        objCsvRecord.Word21 = Float1234
-                                        Float1234 = BitConverter.ToInt16(lByte_12, 0)
+                                        objCsvRecord.Word21 = BitConverter.ToUInt16(lByte_21, 0)
                                         m_SbCSVLinetemp.Append(",Signed16_12")
-                                        objCsvRecord.Signed16_12 = Float1234
-                                        Float1234 = BitConverter.ToInt16(lByte_21, 0)
+                                        objCsvRecord.Signed16_12 = BitConverter.ToInt16(lByte_12, 0)
                                         m_SbCSVLinetemp.Append(",Signed16_21")
-                                        objCsvRecord.Signed16_21 = Float1234
+                                        objCsvRecord.Signed16_21 = BitConverter.ToInt16(lByte_21, 0)
                                     End If
 
                                     'parse 32 bit data 
@@ -390,60 +373,48 @@ Public Class frmModbusSub
                                         lByte_1234(1) = _OBJRXBYTES(i + 1)
                                         lByte_1234(2) = _OBJRXBYTES(i + 2)
                                         lByte_1234(3) = _OBJRXBYTES(i + 3)
-                                        Float1234 = BitConverter.ToSingle(lByte_1234, 0)
                                         m_SbCSVLinetemp.Append(",Float1234")
-                                        objCsvRecord.Float1234 = Float1234
-                                        Float1234 = BitConverter.ToUInt32(lByte_1234, 0)
+                                        objCsvRecord.Float1234 = BitConverter.ToSingle(lByte_1234, 0)
                                         m_SbCSVLinetemp.Append(",Long1234")
-                                        objCsvRecord.Long1234 = Float1234
-                                        Float1234 = BitConverter.ToInt32(lByte_1234, 0)
+                                        objCsvRecord.Long1234 = BitConverter.ToUInt32(lByte_1234, 0)
                                         m_SbCSVLinetemp.Append(",Signed32_1234")
-                                        objCsvRecord.Signed32_1234 = Float1234
+                                        objCsvRecord.Signed32_1234 = BitConverter.ToInt32(lByte_1234, 0)
                                         ' next value 
                                         lByte_2143(0) = _OBJRXBYTES(i + 1)
                                         lByte_2143(1) = _OBJRXBYTES(i)
                                         lByte_2143(2) = _OBJRXBYTES(i + 3)
                                         lByte_2143(3) = _OBJRXBYTES(i + 2)
 
-                                        Float1234 = BitConverter.ToSingle(lByte_2143, 0)
                                         m_SbCSVLinetemp.Append(",Float2143")
-                                        objCsvRecord.Float2143 = Float1234
-                                        Float1234 = BitConverter.ToUInt32(lByte_2143, 0)
+                                        objCsvRecord.Float2143 = BitConverter.ToSingle(lByte_2143, 0)
                                         m_SbCSVLinetemp.Append(",Long_2143")
-                                        objCsvRecord.Long2143 = Float1234
-                                        Float1234 = BitConverter.ToInt32(lByte_2143, 0)
+                                        objCsvRecord.Long2143 = BitConverter.ToUInt32(lByte_2143, 0)
                                         m_SbCSVLinetemp.Append(",Signed32_2143")
-                                        objCsvRecord.Signed32_2143 = Float1234
+                                        objCsvRecord.Signed32_2143 = BitConverter.ToInt32(lByte_2143, 0)
 
                                         ' next value 
                                         lByte_3412(0) = _OBJRXBYTES(i + 2)
                                         lByte_3412(1) = _OBJRXBYTES(i + 3)
                                         lByte_3412(2) = _OBJRXBYTES(i)
                                         lByte_3412(3) = _OBJRXBYTES(i + 1)
-                                        Float1234 = BitConverter.ToSingle(lByte_3412, 0)
                                         m_SbCSVLinetemp.Append(",Float_3412")
-                                        objCsvRecord.Float3412 = Float1234
-                                        Float1234 = BitConverter.ToUInt32(lByte_3412, 0)
+                                        objCsvRecord.Float3412 = BitConverter.ToSingle(lByte_3412, 0)
                                         m_SbCSVLinetemp.Append(",Long_3412")
-                                        objCsvRecord.Long3412 = Float1234
-                                        Float1234 = BitConverter.ToInt32(lByte_3412, 0)
+                                        objCsvRecord.Long3412 = BitConverter.ToUInt32(lByte_3412, 0)
                                         m_SbCSVLinetemp.Append(",Signed32_3412")
-                                        objCsvRecord.Signed32_3412 = Float1234
+                                        objCsvRecord.Signed32_3412 = BitConverter.ToInt32(lByte_3412, 0)
 
                                         ' next value 
                                         lByte_4321(0) = _OBJRXBYTES(i + 3)
                                         lByte_4321(1) = _OBJRXBYTES(i + 2)
                                         lByte_4321(2) = _OBJRXBYTES(i + 1)
                                         lByte_4321(3) = _OBJRXBYTES(i)
-                                        Float1234 = BitConverter.ToSingle(lByte_4321, 0)
                                         m_SbCSVLinetemp.Append(",Float_4321")
-                                        objCsvRecord.Float4321 = Float1234
-                                        Float1234 = BitConverter.ToUInt32(lByte_4321, 0)
+                                        objCsvRecord.Float4321 = BitConverter.ToSingle(lByte_4321, 0)
                                         m_SbCSVLinetemp.Append(",Long_4321")
-                                        objCsvRecord.Long4321 = Float1234
-                                        Float1234 = BitConverter.ToInt32(lByte_4321, 0)
+                                        objCsvRecord.Long4321 = BitConverter.ToUInt32(lByte_4321, 0)
                                         m_SbCSVLinetemp.Append(",Signed32_4321")
-                                        objCsvRecord.Signed32_4321 = Float1234
+                                        objCsvRecord.Signed32_4321 = BitConverter.ToInt32(lByte_4321, 0)
 
                                     End If
 
@@ -462,17 +433,14 @@ Public Class frmModbusSub
                                         lByte_12345678(6) = _OBJRXBYTES(i + 6)
                                         lByte_12345678(7) = _OBJRXBYTES(i + 7)
 
-                                        Float1234 = BitConverter.ToDouble(lByte_12345678, 0)
                                         m_SbCSVLinetemp.Append(",Double_12345678")
-                                        objCsvRecord.Double_12345678 = Float1234
+                                        objCsvRecord.Double_12345678 = BitConverter.ToDouble(lByte_12345678, 0)
 
-                                        Float1234 = BitConverter.ToInt64(lByte_12345678, 0)
                                         m_SbCSVLinetemp.Append(",Signed64_12345678")
-                                        objCsvRecord.Signed64_12345678 = Float1234
+                                        objCsvRecord.Signed64_12345678 = BitConverter.ToInt64(lByte_12345678, 0)
 
-                                        Float1234 = BitConverter.ToUInt64(lByte_12345678, 0)
                                         m_SbCSVLinetemp.Append(",UnSigned64_12345678")
-                                        objCsvRecord.UnSigned64_12345678 = Float1234
+                                        objCsvRecord.UnSigned64_12345678 = BitConverter.ToUInt64(lByte_12345678, 0)
 
                                         'next value 
                                         lByte_21436587(0) = _OBJRXBYTES(i + 1)
@@ -484,17 +452,14 @@ Public Class frmModbusSub
                                         lByte_21436587(6) = _OBJRXBYTES(i + 7)
                                         lByte_21436587(7) = _OBJRXBYTES(i + 6)
 
-                                        Float1234 = BitConverter.ToDouble(lByte_21436587, 0)
                                         m_SbCSVLinetemp.Append(",Double_21436587")
-                                        objCsvRecord.Double_21436587 = Float1234
+                                        objCsvRecord.Double_21436587 = BitConverter.ToDouble(lByte_21436587, 0)
 
-                                        Float1234 = BitConverter.ToInt64(lByte_21436587, 0)
                                         m_SbCSVLinetemp.Append(",Signed64_21436587")
-                                        objCsvRecord.Signed64_21436587 = Float1234
+                                        objCsvRecord.Signed64_21436587 = BitConverter.ToInt64(lByte_21436587, 0)
 
-                                        Float1234 = BitConverter.ToUInt64(lByte_21436587, 0)
                                         m_SbCSVLinetemp.Append(",UnSigned64_21436587")
-                                        objCsvRecord.UnSigned64_21436587 = Float1234
+                                        objCsvRecord.UnSigned64_21436587 = BitConverter.ToUInt64(lByte_21436587, 0)
 
                                         'next value 
 
@@ -507,17 +472,14 @@ Public Class frmModbusSub
                                         lByte_34127856(6) = _OBJRXBYTES(i + 4)
                                         lByte_34127856(7) = _OBJRXBYTES(i + 5)
 
-                                        Float1234 = BitConverter.ToDouble(lByte_34127856, 0)
                                         m_SbCSVLinetemp.Append(",Double_34127856")
-                                        objCsvRecord.Double_34127856 = Float1234
+                                        objCsvRecord.Double_34127856 = BitConverter.ToDouble(lByte_34127856, 0)
 
-                                        Float1234 = BitConverter.ToInt64(lByte_34127856, 0)
                                         m_SbCSVLinetemp.Append(",Signed64_34127856")
-                                        objCsvRecord.Signed64_34127856 = Float1234
+                                        objCsvRecord.Signed64_34127856 = BitConverter.ToInt64(lByte_34127856, 0)
 
-                                        Float1234 = BitConverter.ToUInt64(lByte_34127856, 0)
                                         m_SbCSVLinetemp.Append(",UnSigned64_34127856")
-                                        objCsvRecord.UnSigned64_34127856 = Float1234
+                                        objCsvRecord.UnSigned64_34127856 = BitConverter.ToUInt64(lByte_34127856, 0)
 
 
                                         'next value 
@@ -530,17 +492,14 @@ Public Class frmModbusSub
                                         lByte_43218765(6) = _OBJRXBYTES(i + 5)
                                         lByte_43218765(7) = _OBJRXBYTES(i + 4)
 
-                                        Float1234 = BitConverter.ToDouble(lByte_43218765, 0)
                                         m_SbCSVLinetemp.Append(",Double_43218765")
-                                        objCsvRecord.Double_43218765 = Float1234
+                                        objCsvRecord.Double_43218765 = BitConverter.ToDouble(lByte_43218765, 0)
 
-                                        Float1234 = BitConverter.ToInt64(lByte_43218765, 0)
                                         m_SbCSVLinetemp.Append(",Signed64_43218765")
-                                        objCsvRecord.Signed64_43218765 = Float1234
+                                        objCsvRecord.Signed64_43218765 = BitConverter.ToInt64(lByte_43218765, 0)
 
-                                        Float1234 = BitConverter.ToUInt64(lByte_43218765, 0)
                                         m_SbCSVLinetemp.Append(",UnSigned64_43218765")
-                                        objCsvRecord.UnSigned64_43218765 = Float1234
+                                        objCsvRecord.UnSigned64_43218765 = BitConverter.ToUInt64(lByte_43218765, 0)
 
                                         'next value 
 
@@ -553,17 +512,14 @@ Public Class frmModbusSub
                                         lByte_87654321(6) = _OBJRXBYTES(i + 1)
                                         lByte_87654321(7) = _OBJRXBYTES(i)
 
-                                        Float1234 = BitConverter.ToDouble(lByte_87654321, 0)
                                         m_SbCSVLinetemp.Append(",Double_87654321")
-                                        objCsvRecord.Double_87654321 = Float1234
+                                        objCsvRecord.Double_87654321 = BitConverter.ToDouble(lByte_87654321, 0)
 
-                                        Float1234 = BitConverter.ToInt64(lByte_87654321, 0)
                                         m_SbCSVLinetemp.Append(",Signed64_87654321")
-                                        objCsvRecord.Signed64_87654321 = Float1234
+                                        objCsvRecord.Signed64_87654321 = BitConverter.ToInt64(lByte_87654321, 0)
 
-                                        Float1234 = BitConverter.ToUInt64(lByte_87654321, 0)
                                         m_SbCSVLinetemp.Append(",UnSigned64_87654321")
-                                        objCsvRecord.UnSigned64_87654321 = Float1234
+                                        objCsvRecord.UnSigned64_87654321 = BitConverter.ToUInt64(lByte_87654321, 0)
 
                                         'next value 
                                         lByte_78563412(0) = _OBJRXBYTES(i + 6)
@@ -575,17 +531,14 @@ Public Class frmModbusSub
                                         lByte_78563412(6) = _OBJRXBYTES(i)
                                         lByte_78563412(7) = _OBJRXBYTES(i + 1)
 
-                                        Float1234 = BitConverter.ToDouble(lByte_78563412, 0)
                                         m_SbCSVLinetemp.Append(",Double_78563412")
-                                        objCsvRecord.Double_78563412 = Float1234
+                                        objCsvRecord.Double_78563412 = BitConverter.ToDouble(lByte_78563412, 0)
 
-                                        Float1234 = BitConverter.ToInt64(lByte_78563412, 0)
                                         m_SbCSVLinetemp.Append(",Signed64_78563412")
-                                        objCsvRecord.Signed64_78563412 = Float1234
+                                        objCsvRecord.Signed64_78563412 = BitConverter.ToInt64(lByte_78563412, 0)
 
-                                        Float1234 = BitConverter.ToUInt64(lByte_78563412, 0)
                                         m_SbCSVLinetemp.Append(",UnSigned64_78563412")
-                                        objCsvRecord.UnSigned64_78563412 = Float1234
+                                        objCsvRecord.UnSigned64_78563412 = BitConverter.ToUInt64(lByte_78563412, 0)
 
                                         'next value 
 
@@ -598,17 +551,14 @@ Public Class frmModbusSub
                                         lByte_65872143(6) = _OBJRXBYTES(i + 3)
                                         lByte_65872143(7) = _OBJRXBYTES(i + 2)
 
-                                        Float1234 = BitConverter.ToDouble(lByte_65872143, 0)
                                         m_SbCSVLinetemp.Append(",Double_65872143")
-                                        objCsvRecord.Double_65872143 = Float1234
+                                        objCsvRecord.Double_65872143 = BitConverter.ToDouble(lByte_65872143, 0)
 
-                                        Float1234 = BitConverter.ToInt64(lByte_65872143, 0)
                                         m_SbCSVLinetemp.Append(",Signed64_65872143")
-                                        objCsvRecord.Signed64_65872143 = Float1234
+                                        objCsvRecord.Signed64_65872143 = BitConverter.ToInt64(lByte_65872143, 0)
 
-                                        Float1234 = BitConverter.ToUInt64(lByte_65872143, 0)
                                         m_SbCSVLinetemp.Append(",UnSigned64_65872143")
-                                        objCsvRecord.UnSigned64_65872143 = Float1234
+                                        objCsvRecord.UnSigned64_65872143 = BitConverter.ToUInt64(lByte_65872143, 0)
 
                                         'next value 
                                         lByte_56781234(0) = _OBJRXBYTES(i + 4)
@@ -620,17 +570,14 @@ Public Class frmModbusSub
                                         lByte_56781234(6) = _OBJRXBYTES(i + 2)
                                         lByte_56781234(7) = _OBJRXBYTES(i + 3)
 
-                                        Float1234 = BitConverter.ToDouble(lByte_56781234, 0)
                                         m_SbCSVLinetemp.Append(",Double_56781234")
-                                        objCsvRecord.Double_56781234 = Float1234
+                                        objCsvRecord.Double_56781234 = BitConverter.ToDouble(lByte_56781234, 0)
 
-                                        Float1234 = BitConverter.ToInt64(lByte_56781234, 0)
                                         m_SbCSVLinetemp.Append(",Signed64_56781234")
-                                        objCsvRecord.Signed64_56781234 = Float1234
+                                        objCsvRecord.Signed64_56781234 = BitConverter.ToInt64(lByte_56781234, 0)
 
-                                        Float1234 = BitConverter.ToUInt64(lByte_56781234, 0)
                                         m_SbCSVLinetemp.Append(",UnSigned64_56781234")
-                                        objCsvRecord.UnSigned64_56781234 = Float1234
+                                        objCsvRecord.UnSigned64_56781234 = BitConverter.ToUInt64(lByte_56781234, 0)
 
                                     End If
 
@@ -779,8 +726,8 @@ Public Class frmModbusSub
                                 Dim lByte_65872143(7) As Byte
                                 Dim lByte_56781234(7) As Byte
 
-                                ' As in the serial branch, every value passes through a Double
-                                ' before it is stored.
+                                ' Each value is held in this Double for both the comma-separated
+                                ' line and the record.
                                 Dim lfloatDouble As Double
 
                                 'parse data 
