@@ -108,8 +108,8 @@ Public Class frmModbusSub
         ConnectToolStripMenuItem.Enabled = False
         DisconnectToolStripMenuItem.Enabled = True
         btnRead1.Enabled = True
-        Dim lfrmModbuMain As New frmModbusMain
-        lfrmModbuMain.ShowDialog()
+        Dim lfrmModbusMain As New frmModbusMain
+        lfrmModbusMain.ShowDialog()
         ' The dialog ends hidden, not closed, and Mono gives back the windows that a dialog
         ' disabled only when it closes.
         Me.Enabled = True
@@ -180,17 +180,17 @@ Public Class frmModbusSub
                 If cmbModbusPointType.Text = "03 : HOLDING REGISTER" Then
                     ' Tag1 is an Int32, so the concatenated text is converted to a number: "4" &
                     ' "3901" gives 43901.
-                    Tag1 = "4" & txtDeviceAddress.Text.ToString
-                    mintMBSFunCode = "3"
+                    Tag1 = "4" & txtDeviceAddress.Text
+                    mintMBSFunCode = Modbus.enmMbsFunCode.Read_Holding_Reg
                 ElseIf cmbModbusPointType.Text = "04 : INPUT REGISTER" Then
                     Tag1 = "3" & txtDeviceAddress.Text
-                    mintMBSFunCode = "4"
+                    mintMBSFunCode = Modbus.enmMbsFunCode.Read_Input_Reg
                 ElseIf cmbModbusPointType.Text = "02 : INPUT STATUS" Then
                     Tag1 = "1" & txtDeviceAddress.Text
-                    mintMBSFunCode = "2"
+                    mintMBSFunCode = Modbus.enmMbsFunCode.Read_Input_Status
                 ElseIf cmbModbusPointType.Text = "01 : COIL STATUS" Then
                     Tag1 = "0" & txtDeviceAddress.Text
-                    mintMBSFunCode = "1"
+                    mintMBSFunCode = Modbus.enmMbsFunCode.Read_Coil_Status
                 End If
 
                 Select Case gstrConnectionType.ToLower ' Using switch case for Connection type
